@@ -2,14 +2,13 @@ Imports System.Reflection
 Imports DAO
 
 'Interact with the DAO
-<System.Runtime.InteropServices.Guid("281c5981-5430-4a97-962a-54a434057647"),
-Microsoft.VisualBasic.ComClass(DAOAccess.ClassId, DAOAccess.InterfaceId, DAOAccess.EventsId)>
+<Microsoft.VisualBasic.ComClass(DAOAccess.ClassId, DAOAccess.InterfaceId, DAOAccess.EventsId)>
 Public Class DAOAccess
     Inherits AccessManager
 
 
     ''' <summary>
-    ''' ClassId matches the Guid attribute on the class. Changing any of these identifiers breaks
+    ''' ClassId is the class's COM Guid, given through ComClass. Changing any of these identifiers breaks
     ''' COM clients that registered the old ones.
     ''' </summary>
     Public Const ClassId As String = "281c5981-5430-4a97-962a-54a434057647"

@@ -2116,7 +2116,7 @@ Public Class ObraNex
             Case Is = "instr"
                 ' A start position of 0 or less returns "0" without calling InStr.
                 If Val(strHikisu(0)) > 0 Then
-                    strWork = InStr(Val(strHikisu(0)), strHikisu(1), strHikisu(2))
+                    strWork = InStr(CInt(Val(strHikisu(0))), strHikisu(1), strHikisu(2))
                 Else
                     strWork = "0"
                 End If
