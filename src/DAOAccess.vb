@@ -1335,6 +1335,9 @@ Public Class DAOAccess
             End If
             ' Any recordset already in this slot is replaced without being closed.
             dao_rs(intRecordset) = dao_db(intDatabase).OpenRecordset(strRecordset, objType, objOptions, objLockEdit)
+            ' Registered so that Close_Database closes it through Close_Recordset.
+            dao_recordset_database(intRecordset.ToString) = intDatabase.ToString
+            dao_recordset_name(intRecordset.ToString) = dao_rs(intRecordset).Name
             Return True
         Catch e As Exception
             _myEventlog.WriteEntry(e.Message, EventLogEntryType.Warning, 1, Nothing, Nothing, Nothing)
