@@ -476,7 +476,7 @@ Public Class SkFile
                 strToPath = mstrToPath
 
                 'ファイルコピー
-                My.Computer.FileSystem.CopyFile(strFromPath, _
+                FileIO.FileSystem.CopyFile(strFromPath, _
                                                 strToPath, _
                                                 FileIO.UIOption.OnlyErrorDialogs, _
                                                 FileIO.UICancelOption.DoNothing)
@@ -538,7 +538,7 @@ LOOP_WAIT:
         strToPath = mstrToPath
 
         '//ファイル削除
-        My.Computer.FileSystem.DeleteFile(strFromPath, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+        FileIO.FileSystem.DeleteFile(strFromPath, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
 
     End Sub
 
