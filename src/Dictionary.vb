@@ -853,7 +853,7 @@ Public Class Dictionary
         Try
             If dic.ContainsKey(strKey) Then
                 'ディクショナリにキーが存在するばあい
-                If TypeOf (dic(strKey)) Is Integer Then
+                If TypeOf (dic(strKey)) Is Integer OrElse TypeOf (dic(strKey)) Is Long Then
                     Ret = CLng(dic(strKey))
                 End If
             End If
