@@ -662,18 +662,18 @@ Public Class ObraNex
                                     ' On a 5, only the kept digit before it decides: odd goes up
                                     ' one unit, even stays. Later digits do not take part.
                                     If CInt(strMoto小数部.Substring(int桁 - 1, 1)) Mod 2 = 1 Then
-                                        ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", 31)
+                                        ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", int桁)
                                     Else
                                         ピッタリ値 = strHaretu(0) & "." & strMoto小数部.Substring(0, int桁)
                                     End If
                                 Case Is = "6"
-                                    ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", 31)
+                                    ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", int桁)
                                 Case Is = "7"
-                                    ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", 31)
+                                    ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", int桁)
                                 Case Is = "8"
-                                    ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", 31)
+                                    ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", int桁)
                                 Case Is = "9"
-                                    ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", 31)
+                                    ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", int桁)
                             End Select
                         ' Adds 9 in the first cut place and then cuts: "1.231" at 2 becomes
                         ' "1.240", then "1.24", while "1.230" becomes "1.239", then "1.23".

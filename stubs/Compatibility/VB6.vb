@@ -8,6 +8,9 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
         Public Function Format(ByVal Expression As Object, Optional ByVal Style As String = "",
                                Optional ByVal DayOfWeek As FirstDayOfWeek = FirstDayOfWeek.Sunday,
                                Optional ByVal WeekOfYear As FirstWeekOfYear = FirstWeekOfYear.Jan1) As String
+            ' Like VB6, text that reads as a number or a date is formatted as one.
+            If TypeOf Expression Is String AndAlso IsNumeric(Expression) Then Expression = CDbl(Expression)
+            If TypeOf Expression Is String AndAlso IsDate(Expression) Then Expression = CDate(Expression)
             Return Strings.Format(Expression, Style)
         End Function
 
