@@ -46,6 +46,19 @@ Public Class TextHelperTests
     End Sub
 
     <Fact>
+    Public Sub KeywordsAndDelimitersAreEncoded()
+        Dim word As String = "a=b;c" & vbCrLf & "d"
+        Dim encoded As String = _data.KeywordHenkanToWord(word)
+        Assert.DoesNotContain(";", encoded)
+        Assert.DoesNotContain("=", encoded)
+        Assert.Equal(word, _data.KeywordHenkanToKey(encoded))
+        Assert.Equal("a;b", _data.KeywordHenkanToKey("a[ｾﾐｺﾛﾝ]b"))
+        Assert.Equal("[x](y)|", _data.Delimita_Keyword_Nrrow("［x］（y）｜"))
+        Assert.Equal("[x]（y）", _data.Delimita_Keyword_Nrrow("［x］（y）", "[,]"))
+        Assert.Equal("a／b", _data.ファイル名禁則文字処理("a/b"))
+    End Sub
+
+    <Fact>
     Public Sub ParametersAreReadAndWritten()
         Dim prm As String = "A=1; B =two;C=3;"
         Assert.Equal("two", _data.PrmGet(prm, "B"))
