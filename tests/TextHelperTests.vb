@@ -1,3 +1,4 @@
+Imports System.Collections.Generic
 Imports Xunit
 
 Public Class TextHelperTests
@@ -74,6 +75,97 @@ Public Class TextHelperTests
         Assert.Equal("A=0;", _data.PrmSet_Delimita付加("A=0;"))
         Assert.True(_data.keyVlue文字列比較("A=1;B=2;", "B=2;A=1;"))
         Assert.False(_data.keyVlue文字列比較("A=1;B=2;", "A=1;B=3;"))
+        Assert.True(_data.keyVlue文字列比較("A=1,B=2", "B=2,A=1", ","))
+        Assert.False(_data.keyVlue文字列比較("A=1,B=2", "B=3,A=1", ","))
+
+        Assert.Equal("a=1;B=5", _data.PrmSet("a=1;B=2", New Dictionary(Of String, String) From {{"b", "5"}}))
+        Assert.Equal("a=1|c=x=y", _data.PrmSet("a=1", "c=x=y", "|"))
+        Assert.Equal("k=v", _data.PrmSet("", New Dictionary(Of String, String) From {{"k", "v"}}, ";"))
+        Assert.Equal("1", _data.PrmGet("Key=1;", "key", ";", False))
+        Assert.Equal("1=2", _data.PrmGet("式=1=2;", "式"))
+    End Sub
+
+    <Fact>
+    Public Sub KanaRunsUnitsAndDatesAreTidied()
+        Assert.Equal({"カタカナ", "ｶﾀｶﾅ", "カタカナ"}, _data.GetKatakana("あカタカナとｶﾀｶﾅとカタカナ", False))
+        Assert.Equal({"カタカナ", "ｶﾀｶﾅ"}, _data.GetKatakana("あカタカナとｶﾀｶﾅとカタカナ", True))
+        Assert.Empty(_data.GetKatakana(" ", False))
+        Assert.Equal("１０ｃｍ　２ｌ　φ１００ｍｍ×２００", _data.MojiSeiri_Itigenka_単位("10㎝ 2リットル φ100mmx200"))
+        Assert.Equal("", _data.MojiSeiri_Itigenka_単位(Nothing))
+
+        Dim value As String = "2020/5/1"
+        Assert.True(_data.日付文字列("西暦年月", value))
+        Assert.Equal("2020年05月", value)
+        value = "2020/5/1"
+        _data.日付文字列("和暦年月日", value)
+        Assert.Equal("令和02年05月01日", value)
+        value = "2020/04/01"
+        _data.日付文字列("西暦年度", value)
+        Assert.Equal("2020年度", value)
+        value = "not a date"
+        _data.日付文字列("和暦年月日２", value)
+        Assert.Equal("　年　月　日", value)
+        value = "x"
+        _data.日付文字列("和暦年度２", value)
+        Assert.Equal("　年度", value)
+        value = "x"
+        _data.日付文字列("和暦年月", value)
+        Assert.Equal("", value)
+        Assert.Equal("a" & vbCrLf & "b", ObraNex.SybeNorData.SK_MojiChikan("a<MENU>b", "<menu>", ""))
+    End Sub
+
+    <Fact>
+    Public Sub ParameterCenterRecordsAreReadAndUpdated()
+        Dim names As String() = _data.ParameterCenter属性名配列("鋼管[径]100[長]5|other")
+        Assert.Equal({"-項目名-", "径", "長"}, names)
+        Assert.Equal({"-項目名-" & vbTab & "鋼管", "径" & vbTab & "100", "長" & vbTab & "5"}, _data.ParameterCenter値取出("鋼管[径]100[長]5", names))
+        Assert.Equal("100", _data.ParameterCenter値取出("鋼管[径]100[長]5", names, "径"))
+        Assert.Equal("", _data.ParameterCenter値取出("鋼管[径]100[長]5", names, "幅"))
+        Assert.Equal("鋼管[径]150[長]5", _data.ParameterCenter値更新("鋼管[径]100[長]5", names, "径", "150"))
+        Assert.Equal("鋼管[径]100[長]5", _data.ParameterCenter値更新("鋼管[径]100[長]5", names, "幅", "1"))
+
+        Dim dated As String = "管[開始年月日]2020/04/01[終了年月日]2021/03/31[径]50"
+        Dim datedNames As String() = _data.ParameterCenter属性名配列(dated)
+        Assert.True(_data.ParameterCenter値取出_有効範囲判定("2021/03/31", _data.ParameterCenter値取出(dated, datedNames)))
+        Assert.False(_data.ParameterCenter値取出_有効範囲判定("2021/04/01", _data.ParameterCenter値取出(dated, datedNames)))
+        Assert.True(_data.ParameterCenter値取出_有効範囲判定("not a date", _data.ParameterCenter値取出(dated, datedNames)))
+        Assert.Equal("50", _data.ParameterCenter値取出("2020/10/01", dated, datedNames, "径"))
+        Assert.Equal("", _data.ParameterCenter値取出("2019/10/01", dated, datedNames, "径"))
+        Assert.Equal({""}, _data.ParameterCenter値取出("2019/10/01", dated, datedNames))
+        Assert.Equal("管[開始年月日]2020/04/01[終了年月日]2021/03/31[径]60", _data.ParameterCenter値更新("2020/10/01", dated, datedNames, "径", "60"))
+        Assert.Equal("", _data.ParameterCenter値更新("2022/10/01", dated, datedNames, "径", "60"))
+
+        Dim records As String() = _data.ParameterCenter_PrmGet({"鋼管[径]100[長]5", "鋼板[径]7"})
+        Assert.Equal(2, records.Length)
+        Assert.Equal("-項目名-" & vbTab & "鋼板" & vbCrLf & "径" & vbTab & "7", records(1))
+
+        Dim prm As New Dictionary(Of String, Object) From {
+            {"対象文字列", "鋼管[開始年月日]2020/04/01[径]100|鋼板[開始年月日]2022/04/01[径]［7］|鉄[径]8"},
+            {"取得項目", "-項目名-[,]径"}, {"歩掛年月", "2021/01/01"}}
+        Assert.True(_data.ParameterCenter_値取得(prm))
+        Assert.Equal(1, prm("行数"))
+        Assert.Equal(2, prm("項目数"))
+        Dim rows As String(,) = prm("戻配列")
+        Assert.Equal({"鋼管", "100", "鉄", "8"}, {rows(0, 0), rows(0, 1), rows(1, 0), rows(1, 1)})
+
+        Assert.Equal("True", _data.parameterCenter_ValueGet("管[表示する]種別:A[幅]3|板[表示する]x", "管", "表示する", "種別:A;種別:B"))
+        Assert.Equal("False", _data.parameterCenter_ValueGet("管[表示する]種別:C", "管", "表示する", "種別:A;種別:B"))
+        Assert.Equal("3", _data.parameterCenter_ValueGet("管[表示する]種別:A[幅]3", "管", "幅", ""))
+        Assert.Equal("", _data.parameterCenter_ValueGet("管[幅]3", "板", "幅", ""))
+    End Sub
+
+    <Fact>
+    Public Sub SerializedValuesAreReadByTwoKeys()
+        Dim text As String = ""
+        Dim helper As New Global.Dictionary
+        helper.dicserialize(-1, New Dictionary(Of String, Object) From {
+            {"A", New Dictionary(Of String, Object) From {{"B", "v"}, {"C", New Dictionary(Of String, Object) From {{"D", "w"}}}}}, {"E", "plain"}}, text)
+        Assert.Equal("v", _data.Get_dicserializeValue(text, "A", "B"))
+        Assert.Equal("", _data.Get_dicserializeValue(text, "A", "X"))
+        Assert.Equal("", _data.Get_dicserializeValue(text, "E", "B"))
+        Dim nested As New Dictionary(Of String, Object)
+        helper.dicserializeReverce(0, nested, _data.Get_dicserializeValue(text, "A", "C"))
+        Assert.Equal("w", nested("D"))
     End Sub
 
 End Class

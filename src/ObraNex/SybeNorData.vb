@@ -821,7 +821,7 @@ Public Class SybeNorData
             For Each a In keyt
                 If Split(a, "=").Count = 2 Then
                     Dim k As String = Split(a, "=")(0)
-                    If PrmGet(strB, k).Trim <> PrmGet(strA, k).Trim Then
+                    If PrmGet(strB, k, strDelimita).Trim <> PrmGet(strA, k, strDelimita).Trim Then
                         flg = False
                         Exit For
                     End If
@@ -833,7 +833,7 @@ Public Class SybeNorData
                 For Each a In keyb
                     If Split(a, "=").Count = 2 Then
                         Dim k As String = Split(a, "=")(0)
-                        If PrmGet(strB, k).Trim <> PrmGet(strA, k).Trim Then
+                        If PrmGet(strB, k, strDelimita).Trim <> PrmGet(strA, k, strDelimita).Trim Then
                             flg = False
                             Exit For
                         End If
