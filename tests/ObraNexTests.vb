@@ -108,6 +108,21 @@ Public Class ObraNexTests
     End Sub
 
     <Fact>
+    Public Sub QuantitiesAreDividedAndRoundedByMode()
+        Assert.Equal(0D, _calc.Santeitani_Keisan(0D, 5D, 40.5D, 0, 0, 0, 0, 0))
+        Assert.Equal(0D, _calc.Santeitani_Keisan(5D, 0D, 40.5D, 0, 0, 0, 0, 0))
+        Assert.Equal(1D, _calc.Santeitani_Keisan(10D, 5D, 40.5D, 0, 0, 0, 0, 1))
+        Assert.Equal(12.35D, _calc.Santeitani_Keisan(1D, 12.3456D, 40.5D, 0, 0, 0, 0, 0))
+        Assert.Equal(-12.35D, _calc.Santeitani_Keisan(1D, -12.3456D, 40.5D, 0, 1, 0, 0, 0))
+        Assert.Equal(12.3D, _calc.Santeitani_Keisan(1D, 12.3456D, 30.5D, 0, 0, 0, 0, 0))
+        Assert.Equal(12300D, _calc.Santeitani_Keisan(1D, 12345.6D, 50.5D, 3, 0, 0, 0, 0))
+        Assert.Equal(12D, _calc.Santeitani_Keisan(1D, 12.34D, 50.5D, 4, 0, 0, 0, 0))
+        Assert.Equal(12D, _calc.Santeitani_Keisan(1D, 12.5D, 100D, 0, 0, 0, 0, 0))
+        Assert.Equal(_calc.Santeitani_Keisan(1D, 12.5D, 100D, 0, 0, 1, 0, 0), _calc.Santeitani_Keisan(1D, 12.5D, 100D, 0, 0, 0, 0, 0))
+        Assert.Equal(123D, _calc.Santeitani_Keisan(1D, 123.45D, 50.5D, 3, 0, 0, 0, 0))
+    End Sub
+
+    <Fact>
     Public Sub HasuSyoriRoundsAtDigitsOrSignificantDigits()
         Assert.Equal(1230.0, _calc.HasuSyori("四捨五入", -1, 1234.0))
         Assert.Equal(0.38, _calc.HasuSyori("四捨五入", 2, 0.375))
@@ -157,8 +172,13 @@ Public Class ObraNexTests
         Assert.Equal("9", _calc.Function_Syukei("max", {"10", "9", "2"}, 3))
         Assert.Equal("10", _calc.Function_Syukei("max", {"10", "9", "2"}, 3, "数値"))
         Assert.Equal("", _calc.Function_Syukei("unknown", {"1"}, 1))
+        Assert.Equal("10", _calc.Function_Syukei("min", {"10", "9", "2"}, 2))
+        Assert.Equal("2", _calc.Function_Syukei("min", {"10", "9", "2"}, 3, "数値"))
+        Assert.Equal("2020/01/02", _calc.Function_Syukei("max", {"2019/12/31", "2020/01/02"}, 2, "日付"))
         Assert.Equal("2", _calc.Function_Date("month", {"2020/02/15"}, 1))
         Assert.Equal("2019/02/15", _calc.Function_Date("歩掛年月日", {"2020/02/15"}, 1))
+        Assert.Equal("2019/03/01", _calc.Function_Date("歩掛年月日", {"2020/02/29"}, 1))
+        Assert.Equal("15", _calc.Function_Date("day", {"2020/02/15"}, 1))
         Assert.Equal("1,234.50", _calc.Function_String("format$", {"1234.5", "#,##0.00"}, 2))
         Assert.Equal("3", _calc.Function_String("instr", {"1", "abcabc", "c"}, 3))
         Assert.Equal("6", _calc.Function_String("instr", {"4", "abcabc", "c"}, 3))
@@ -167,7 +187,11 @@ Public Class ObraNexTests
         Assert.Equal("abc", _calc.Function_String("取り消し", {"a[x]b[y]c", "[", "]"}, 3))
         Assert.Equal("abc", _calc.Function_String("取り消し", {"abc#def", "#", ""}, 3))
         Assert.Equal("2.5", _calc.Function_Calculation("abs", {"-2.5"}, 1))
-        Assert.Equal("12300", _calc.Function_Calculation("有効桁", {"12345", "3", "四捨五入", ""}, 4))
+        Dim arguments As String() = {"12345", "3", "四捨五入", ""}
+        Assert.Equal("12300", _calc.Function_Calculation("有効桁", arguments, 4))
+        Assert.Equal({"0.5", "0.01"}, {arguments(2), arguments(3)})
+        Assert.Equal("12", _calc.Function_Calculation("有効桁", {"12.34", "3", "切り捨て", "小数位処理"}, 4))
+        Assert.Equal("", _calc.Function_Calculation("有効桁", {"12.34", "0", "", ""}, 4))
         Assert.Equal("4", _calc.Function_Calculation("上下限ﾁｪｯｸ", {"3.5", "3", "4"}, 3))
         Assert.Equal("in", _calc.Function_Calculation("上下限ﾁｪｯｸ出力", {"5", "10", "1", "in", "above", "below"}, 6))
         Assert.Equal("above", _calc.Function_Calculation("上下限ﾁｪｯｸ出力", {"11", "10", "1", "in", "above", "below"}, 6))

@@ -911,7 +911,7 @@ Public Class ObraNex
             If (HasY = -1) Then
                 JIS切り捨て = HasY
             Else
-                JIS切り捨て = HasY - (HasY \ 10 * 10)
+                JIS切り捨て = HasY - ((HasY \ 10) * 10)
             End If
 
             Const SIKI_GENTANI_KEISAN As Integer = 0
@@ -1098,7 +1098,7 @@ Public Class ObraNex
                                             If (KurH = 1) Then
                                                 dWk数量 = CDec(Kuraisage((G014 / G013), 0, 0))
                                             Else
-                                                dWk数量 = ObraNex.HasuSyori("", "切り捨て", 0, G014 / G013)
+                                                dWk数量 = ObraNex.HasuSyori("切り捨て", 0, G014 / G013)
                                             End If
                                         Else
                                             If HasY \ 10 = 5 Then
@@ -1129,7 +1129,7 @@ Public Class ObraNex
                                                     If (KurH = 1) Then
                                                         dWk数量 = CDec(Kuraisage((G014 / G013), 0, 0))
                                                     Else
-                                                        dWk数量 = ObraNex.HasuSyori("", "切り捨て", 0, G014 / G013)
+                                                        dWk数量 = ObraNex.HasuSyori("切り捨て", 0, G014 / G013)
                                                     End If
                                                 End If
                                             Else
