@@ -69,6 +69,8 @@ Public Class DAOAccessTests
         _dao.Close_Workspace(1)
         Assert.Null(_dao.Database_Name(1))
         Assert.Null(_dao.Recordset_Name(5))
+        Assert.True(_dao.OpenDatabase(1, 1, DbPath("b.db"), False, True, Nothing, "", "admin", ""))
+        Assert.Throws(Of Runtime.InteropServices.COMException)(Sub() _dao.Execute_Database(1, "DELETE FROM T"))
 
         _dao.SystemDB = DbPath("system.mdw")
         Assert.Equal(DbPath("system.mdw"), _dao.SystemDB)

@@ -86,6 +86,13 @@ Public Class GlobBTests
         brabeVo.GlobB.Close_Database(11)
         brabeVo.GlobB.Close_Database(10)
 
+        brabeVo.GlobB.OpenDatabase(12, 1, copy)
+        Assert.Equal(copy, brabeVo.GlobB.giDAO.Database_Name(12))
+        Assert.Equal("W1", brabeVo.GlobB.giDAO.Workspace_Name(1))
+        brabeVo.GlobB.Close_Database(12)
+        Dim missing As String = copy & ".missing"
+        Assert.Equal(missing & " OpenDatabase できません。", Assert.Throws(Of Exception)(Function() brabeVo.GlobB.OpenDatabase(12, 1, missing)).Message)
+
         brabeVo.GlobB.SystemDB = "sys.mdw"
         Assert.Equal("sys.mdw", brabeVo.GlobB.SystemDB)
         Assert.True(brabeVo.GlobB.RegSetValue(brabeVo.GlobB.hKeyConstants.HKEY_CURRENT_USER, "Software\SecurityTests", "Name", brabeVo.GlobB.RegTypeConstants.REG_SZ, "value"))

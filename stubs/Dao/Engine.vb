@@ -194,7 +194,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
         End Function
 
         Public Function CreateWorkspace(ByVal Name As String, ByVal UserName As String, ByVal Password As String, Optional ByVal UseType As Object = Nothing) As Workspace
-            Return New Workspace With {.Name = Name, .UserName = UserName}
+            Return New Workspace With {.Name = Name, .Engine = Me}
         End Function
 
         ''' <summary>
@@ -213,7 +213,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
 
     Public Class Workspace
         Public Property Name As String
-        Public Property UserName As String
+        Friend Engine As DBEngine
         Private ReadOnly _databases As New Databases
         Private _inTransaction As Boolean
 
@@ -263,10 +263,14 @@ Namespace Microsoft.Office.Interop.Access.Dao
             _inTransaction = False
         End Sub
 
+        ''' <summary>
+        ''' Closes its databases and leaves the engine's Workspaces, so the name can be used again.
+        ''' </summary>
         Public Sub Close()
             For Each db As Database In _databases
                 db.Close()
             Next
+            Engine.Workspaces.Items.Remove(Me)
         End Sub
     End Class
 
