@@ -174,6 +174,8 @@ Public Class ObraNexTests
         Assert.Equal("", _calc.Function_Syukei("unknown", {"1"}, 1))
         Assert.Equal("10", _calc.Function_Syukei("min", {"10", "9", "2"}, 2))
         Assert.Equal("2", _calc.Function_Syukei("min", {"10", "9", "2"}, 3, "数値"))
+        Assert.Equal("7", _calc.Function_Syukei("ave", {"10", "9", "2"}, 3))
+        Assert.Equal("21.5", _calc.Function_Syukei("sum", {"10", "9.5", "2"}, 3))
         Assert.Equal("2020/01/02", _calc.Function_Syukei("max", {"2019/12/31", "2020/01/02"}, 2, "日付"))
         Assert.Equal("2", _calc.Function_Date("month", {"2020/02/15"}, 1))
         Assert.Equal("2019/02/15", _calc.Function_Date("歩掛年月日", {"2020/02/15"}, 1))

@@ -15,6 +15,9 @@ Public Class TextHelperTests
         Assert.Equal("ガA", _convert.KanaZenkakuHenkan("ｶﾞA"))
         Assert.Equal("ｶﾞＡ", _convert.KanaHankakuHenkan("ガＡ"))
         Assert.Equal("カA", _convert.KanaIgaiHankakuHenkan("カＡ"))
+        Assert.Equal("x１２y", Text.RegularExpressions.Regex.Replace("x12y", "\d+", AddressOf _convert.Zenkaku))
+        Assert.Equal("ｘ12ｙ", Text.RegularExpressions.Regex.Replace("ｘ１２ｙ", "[０-９]+", AddressOf _convert.Hankaku))
+        Assert.Equal("", _convert.Zenkaku(CStr(Nothing)))
     End Sub
 
     <Fact>
@@ -69,6 +72,10 @@ Public Class TextHelperTests
         Assert.Equal("1", dic("A"))
         Assert.Equal("", dic("B"))
         Assert.Equal("A=1;B=", ObraNex.SybeNorData.DictionaryToPrm(dic))
+        Dim pairs = ObraNex.SybeNorData.PrmToDictionary("x:1|y:2", "|", ":")
+        Assert.Equal("2", pairs("y"))
+        Assert.Equal("x:1|y:2", ObraNex.SybeNorData.DictionaryToPrm(pairs, "|", ":"))
+        Assert.ThrowsAny(Of Exception)(Function() ObraNex.SybeNorData.PrmToDictionary("a=b=c"))
         Assert.Equal("1", _data.PrmGet(_data.PrmSet("A=0;B=2;", "A=1;"), "A"))
         Assert.Equal("2", _data.PrmGet(_data.PrmSet("A=0;B=2;", "A=1;"), "B"))
         Assert.Equal("A=0;", _data.PrmSet_Delimita付加("A=0"))
@@ -100,6 +107,9 @@ Public Class TextHelperTests
         _data.日付文字列("和暦年月日", value)
         Assert.Equal("令和02年05月01日", value)
         value = "2020/04/01"
+        _data.日付文字列("西暦年度", value)
+        Assert.Equal("2020年度", value)
+        value = "2020年度"
         _data.日付文字列("西暦年度", value)
         Assert.Equal("2020年度", value)
         value = "not a date"
