@@ -108,7 +108,6 @@ Namespace Microsoft.Office.Interop.Access.Dao
 
     Public Class [Error]
         Public Property Number As Integer
-        Public Property Description As String
     End Class
 
     Public Class Errors
@@ -179,7 +178,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
         Friend Shared Function Fail(ByVal number As Integer, ByVal description As String) As COMException
             SyncLock _errors
                 _errors.Items.Clear()
-                _errors.Items.Add(New [Error] With {.Number = number, .Description = description})
+                _errors.Items.Add(New [Error] With {.Number = number})
             End SyncLock
             Return New COMException(description, &H800A0000 Or number)
         End Function

@@ -12,13 +12,10 @@ Namespace Scripting
             _items.Add(Key, Item)
         End Sub
 
-        Default Public Property Item(ByVal Key As Object) As Object
+        Default Public ReadOnly Property Item(ByVal Key As Object) As Object
             Get
                 Return _items(Key)
             End Get
-            Set(value As Object)
-                _items(Key) = value
-            End Set
         End Property
 
         Public Function Keys() As Object
