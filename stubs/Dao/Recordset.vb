@@ -43,12 +43,13 @@ Namespace Microsoft.Office.Interop.Access.Dao
             End If
             Dim first As Integer = If(table Is Nothing, 0, 1)
             Dim raw As New List(Of Object())
+            Dim names As New List(Of String)
             Dim declared As New List(Of String)
             Try
                 Using cmd = db.Command(sql), reader = cmd.ExecuteReader()
                     For i As Integer = first To reader.FieldCount - 1
-                        _fields.Items.Add(New Field(reader.GetName(i), 0, 0))
-                        declared.Add(If(reader.GetName(i) IsNot Nothing AndAlso _stored.ContainsKey(reader.GetName(i)), "", reader.GetDataTypeName(i)))
+                        names.Add(reader.GetName(i))
+                        declared.Add(If(_stored.ContainsKey(reader.GetName(i)), "", reader.GetDataTypeName(i)))
                     Next
                     While reader.Read()
                         Dim record(reader.FieldCount - 1) As Object
@@ -59,18 +60,17 @@ Namespace Microsoft.Office.Interop.Access.Dao
             Catch ex As Microsoft.Data.Sqlite.SqliteException
                 Throw DBEngine.Fail(ex)
             End Try
-            For i As Integer = 0 To _fields.Count - 1
-                Dim f As Field = _fields.Items(i)
+            For i As Integer = 0 To names.Count - 1
                 Dim size As Integer
                 Dim fieldType As Short
-                If _stored.ContainsKey(f.Name) Then
-                    fieldType = _stored(f.Name).Type
-                    size = _stored(f.Name).Size
+                If _stored.ContainsKey(names(i)) Then
+                    fieldType = _stored(names(i)).Type
+                    size = _stored(names(i)).Size
                 Else
                     Dim column As Integer = i + first
                     fieldType = Values.ParseType(declared(i), raw.Select(Function(r) r(column)).FirstOrDefault(Function(v) v IsNot DBNull.Value), size)
                 End If
-                _fields.Items(i) = New Field(f.Name, fieldType, size) With {.Recordset = Me, .Ordinal = i}
+                _fields.Items.Add(New Field(names(i), fieldType, size) With {.Recordset = Me, .Ordinal = i})
             Next
             For Each record As Object() In raw
                 Dim row As New Row With {.Id = _rows.Count + 1, .RowId = If(first = 1, record(0), Nothing)}
@@ -148,14 +148,16 @@ Namespace Microsoft.Office.Interop.Access.Dao
         End Sub
 
         Public Sub MoveFirst()
-            If Live.Count = 0 Then Throw DBEngine.Fail(3021, "No current record.")
-            MoveTo(Live.First())
+            Dim positions As List(Of Integer) = Live
+            If positions.Count = 0 Then Throw DBEngine.Fail(3021, "No current record.")
+            MoveTo(positions.First())
         End Sub
 
         Public Sub MoveLast()
-            If Live.Count = 0 Then Throw DBEngine.Fail(3021, "No current record.")
+            Dim positions As List(Of Integer) = Live
+            If positions.Count = 0 Then Throw DBEngine.Fail(3021, "No current record.")
             _rows.ForEach(Sub(r) r.Seen = True)
-            MoveTo(Live.Last())
+            MoveTo(positions.Last())
         End Sub
 
         Public Sub MoveNext()
