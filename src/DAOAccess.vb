@@ -518,11 +518,14 @@ Public Class DAOAccess
                 Next
             Next
 
-            ' Unlike the field loop, this reads the source table's Description directly. A source
-            ' table without one makes the method throw after the new table has already been
-            ' appended to the target database.
-            Dim new_desc As DAO.Property = dao_db(intDataBase).TableDefs(strTable).CreateProperty("Description", DAO.DataTypeEnum.dbText, dao_db(intFromDataBase).TableDefs(strFromTable).Properties("Description").Value)
-            dao_db(intDataBase).TableDefs(strTable).Properties.Append(new_desc)
+            ' As for the fields, the table's Description is copied only when the source has one.
+            For Each desc_table As DAO.Property In dao_db(intFromDataBase).TableDefs(strFromTable).Properties
+                If desc_table.Name = "Description" Then
+                    Dim new_desc As DAO.Property = dao_db(intDataBase).TableDefs(strTable).CreateProperty("Description", DAO.DataTypeEnum.dbText, desc_table.Value)
+                    dao_db(intDataBase).TableDefs(strTable).Properties.Append(new_desc)
+                    Exit For
+                End If
+            Next
 
             Return True
         Catch e As Exception
@@ -1274,9 +1277,10 @@ Public Class DAOAccess
         Get
             Dim recordset_temp As DAO.Recordset
             Dim intRecordCount As Integer
-            ' On a snapshot, RecordCount reflects only the records accessed so far. No move
-            ' through the records happens before the count is read here.
+            ' On a snapshot, RecordCount reflects only the records accessed so far, so it moves
+            ' to the last record before the count is read.
             recordset_temp = dao_db(intDatabase).QueryDefs(strQuery).OpenRecordset(DAO.RecordsetTypeEnum.dbOpenSnapshot)
+            If Not recordset_temp.EOF Then recordset_temp.MoveLast()
             ' The temporary recordset is closed before the count is returned. An exception in
             ' between leaves it open.
             intRecordCount = recordset_temp.RecordCount()
@@ -1780,6 +1784,21 @@ Public Class DAOAccess
         Try
             Dim sw As DateTime = Date.Now
             dao_rs(intRecordset).Update(1, False)
+        Catch e As Exception
+            _myEventlog.WriteEntry(e.Message, EventLogEntryType.Warning, 1, Nothing, Nothing, Nothing)
+            _myFilelog.Append(e.Message, EventLogEntryType.Warning, 1)
+            _myMessagelog.Show(e.Message, EventLogEntryType.Warning, 1)
+            Throw
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Cancels the pending AddNew or Edit of the Recordset
+    ''' </summary>
+    ''' <param name="intRecordset">index of Recordset</param>
+    Public Sub CancelUpdate_Recordset(ByVal intRecordset As Integer)
+        Try
+            dao_rs(intRecordset).CancelUpdate()
         Catch e As Exception
             _myEventlog.WriteEntry(e.Message, EventLogEntryType.Warning, 1, Nothing, Nothing, Nothing)
             _myFilelog.Append(e.Message, EventLogEntryType.Warning, 1)

@@ -125,9 +125,13 @@ Public Class DAOAccessTests
     <Fact>
     Public Sub QueriesAreViews()
         CreateSample()
-        Assert.True(_dao.CreateQueryDef(0, "Q", "SELECT * FROM T WHERE BNum > 2"))
+        Assert.True(_dao.CreateQueryDef(0, "Q", "SELECT * FROM T WHERE BNum > 1"))
         Assert.True(_dao.Exists_QueryDef(0, "Q"))
-        Assert.Equal(1, _dao.QueryDefs_RecordCount(0, "Q"))
+        Assert.Equal(2, _dao.QueryDefs_RecordCount(0, "Q"))
+        _dao.CreateQueryDef(0, "All", "SELECT * FROM T")
+        Assert.Equal(3, _dao.QueryDefs_RecordCount(0, "All"))
+        _dao.CreateQueryDef(0, "None", "SELECT * FROM T WHERE BNum < 0")
+        Assert.Equal(0, _dao.QueryDefs_RecordCount(0, "None"))
         _dao.Delete_QueryDef(0, "Q")
         Assert.False(_dao.Exists_QueryDef(0, "Q"))
     End Sub

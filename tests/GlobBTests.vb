@@ -39,6 +39,25 @@ Public Class GlobBTests
         Assert.Equal(DBNull.Value, brabeVo.GlobB.Recordset_Field_Value(20, "BNum"))
         Assert.Equal(Date.MinValue, brabeVo.GlobB.Recordset_Field_Value(20, "DDate"))
         Assert.Equal("x", brabeVo.GlobB.Recordset_Field_Value(20, "AText"))
+        brabeVo.GlobB.Edit_Recordset(20)
+        brabeVo.GlobB.Recordset_Field_Value(20, "DDate") = 45000
+        brabeVo.GlobB.Update_Recordset(20)
+        Assert.Equal(#2023/03/15#, brabeVo.GlobB.Recordset_Field_Value(20, "DDate"))
+
+        Dim erc As Integer = 0
+        Dim msg As String = ""
+        brabeVo.GlobB.Edit_Recordset(20)
+        brabeVo.GlobB.Recordset_Field_Value(20, "AText") = "y"
+        brabeVo.GlobB.CancelUpdate_Recordset(20, erc, 0, msg)
+        Assert.Equal("x", brabeVo.GlobB.Recordset_Field_Value(20, "AText"))
+        brabeVo.GlobB.AddNew_Recordset(20)
+        brabeVo.GlobB.Recordset_Field_Value(20, "I") = 2
+        brabeVo.GlobB.CancelUpdate_Recordset(20, erc, 0, msg)
+        Assert.Equal(0, erc)
+        brabeVo.GlobB.CancelUpdate_Recordset(20, erc, 0, msg)
+        Assert.Equal(1, brabeVo.GlobB.giDAO.Recordset_RecordCount(20))
+        Assert.Equal(3020, erc)
+        Assert.Equal("Update or CancelUpdate without AddNew or Edit.", msg)
         brabeVo.GlobB.Close_Database(10)
     End Sub
 
@@ -77,9 +96,10 @@ Public Class GlobBTests
     Public Sub CopiesTablesAndKeepsSettings()
         Dim copy As String = Path.Combine(Path.GetTempPath(), "globb" & Guid.NewGuid().ToString("N") & ".db")
         brabeVo.GlobB.CreateDatabase(11, 0, copy, "")
-        giDAOTableDescription()
         Assert.True(brabeVo.GlobB.CreateTableDef_CopyFrom(11, "H", 10, "G"))
         Assert.Equal({"H"}, brabeVo.GlobB.Database_TableDefs(11).Select(Function(t) t.Name).ToArray())
+        Assert.Equal(6, CInt(brabeVo.GlobB.giDAO.TableDefs_Fields(11, "H").Count))
+        Assert.Equal("I", brabeVo.GlobB.giDAO.TableDefs_Indexes_Fields(11, "H", "IX")(0).Name)
         brabeVo.GlobB.Delete_TableDef(11, "H")
         Assert.Empty(brabeVo.GlobB.Database_TableDefs(11))
         Assert.Equal(3, CInt(brabeVo.GlobB.Database_Containers(11).Count))
@@ -97,15 +117,7 @@ Public Class GlobBTests
         Assert.Equal("sys.mdw", brabeVo.GlobB.SystemDB)
         Assert.True(brabeVo.GlobB.RegSetValue(brabeVo.GlobB.hKeyConstants.HKEY_CURRENT_USER, "Software\SecurityTests", "Name", brabeVo.GlobB.RegTypeConstants.REG_SZ, "value"))
         Assert.Equal("value", brabeVo.GlobB.RegGetValue(brabeVo.GlobB.hKeyConstants.HKEY_CURRENT_USER, "Software\SecurityTests", "Name", brabeVo.GlobB.RegTypeConstants.REG_SZ, ""))
-        Assert.Equal("", brabeVo.GlobB.RegGetValue(brabeVo.GlobB.hKeyConstants.HKEY_CURRENT_USER, "Software\SecurityTests", "Other", brabeVo.GlobB.RegTypeConstants.REG_SZ, ""))
-    End Sub
-
-    ''' <summary>
-    ''' CreateTableDef_CopyFrom reads the source table's Description, so G is given one.
-    ''' </summary>
-    Private Sub giDAOTableDescription()
-        brabeVo.GlobB.giDAO.CreateProperty(10, "G", "Description", DAO.DataTypeEnum.dbText, "g")
-        brabeVo.GlobB.giDAO.Append_Properties(10, "G")
+        Assert.Equal("既定", brabeVo.GlobB.RegGetValue(brabeVo.GlobB.hKeyConstants.HKEY_CURRENT_USER, "Software\SecurityTests", "Other", brabeVo.GlobB.RegTypeConstants.REG_SZ, "既定"))
     End Sub
 
 End Class

@@ -335,10 +335,8 @@ Public Module GlobB
                                 If IsDate(value) Then
                                 Else
                                     If IsNumeric(value) Then
-                                        ' CInt rounds half to even, so "2.5" becomes 2. A number
-                                        ' outside Int32 range raises OverflowException, which the
-                                        ' outer Catch swallows, so nothing is written.
-                                        value = Date.FromBinary(CInt(value))
+                                        ' A number is a serial date, as in Access.
+                                        value = Date.FromOADate(CDbl(value))
                                     Else
                                         ' Text that is neither a date nor a number is stored as
                                         ' Date.MinValue, not DBNull.
@@ -502,6 +500,16 @@ Public Module GlobB
     '''</summary>
     Public Sub CancelUpdate_Recordset(ByVal intRecordset As Integer,
                                 Optional ByRef Erc As Integer = 0, Optional ByVal Dsp As Integer = 0, Optional ByRef Msg As String = "")
+        Try
+            giDAO.CancelUpdate_Recordset(intRecordset)
+        Catch ex As Exception
+            If Erc = 0 Then Erc = Err.Number
+            Msg = Msg & Err.Description
+            If Dsp <> 0 Then
+                Beep()
+                MsgBox(Msg, MsgBoxStyle.Critical Or MsgBoxStyle.MsgBoxHelp, "確認")
+            End If
+        End Try
     End Sub
 
     ''' <summary>
@@ -613,9 +621,9 @@ Public Module GlobB
 		ByVal lngType As RegTypeConstants, ByVal varDefault As String) As String
 
         Try
-            ' A missing value gives "". A missing key gives Nothing. A non-string value such as a
-            ' DWORD fails the DirectCast, shows the exception and returns Nothing.
-            RegGetValue = DirectCast(Microsoft.Win32.Registry.GetValue(lnghInKey.ToString & "\" & strSubKey, strValName, ""), String)
+            ' A missing value gives varDefault. A missing key gives Nothing. A non-string value such
+            ' as a DWORD fails the DirectCast, shows the exception and returns Nothing.
+            RegGetValue = DirectCast(Microsoft.Win32.Registry.GetValue(lnghInKey.ToString & "\" & strSubKey, strValName, varDefault), String)
         Catch ex As Exception
             MessageBox.Show(ex.ToString())
         End Try

@@ -319,6 +319,11 @@ Namespace Microsoft.Office.Interop.Access.Dao
             Sort()
         End Sub
 
+        Public Sub CancelUpdate()
+            If _buffer Is Nothing Then Throw DBEngine.Fail(3020, "Update or CancelUpdate without AddNew or Edit.")
+            _buffer = Nothing
+        End Sub
+
         Public Sub Delete()
             CheckUpdatable()
             Dim row As Row = Current()
