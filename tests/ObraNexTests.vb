@@ -27,9 +27,11 @@ Public Class ObraNexTests
         Assert.Equal("1.23", _calc.cal_端数処理("切り捨て", "1.239", 2))
         Assert.Equal("1.24", _calc.cal_端数処理("切り上げ", "1.231", 2))
         Assert.Equal("1.23", _calc.cal_端数処理("切り上げ", "1.230", 2))
+        Assert.Equal("1.24", _calc.cal_端数処理("切り上げ", "1.2301", 2))
         Assert.Equal("0.02", _calc.cal_端数処理("jis四捨五入", "0.015", 2))
         Assert.Equal("0.02", _calc.cal_端数処理("JIS四捨五入", "0.025", 2))
         Assert.Equal("0.03", _calc.cal_端数処理("JIS四捨五入", "0.026", 2))
+        Assert.Equal({"3.", "2.", "4."}, {"2.6", "2.5", "3.5"}.Select(Function(v) _calc.cal_端数処理("JIS四捨五入", v, 0)).ToArray())
         Assert.Equal("12", _calc.cal_端数処理("切り捨て", "12", 2))
         Assert.StartsWith("指定の処理は未作製です", _calc.cal_端数処理("unknown", "1.5", 0))
         Assert.StartsWith("整数部の処理は未作製です", _calc.cal_端数処理("切り捨て", "1.5", -1))
@@ -55,6 +57,17 @@ Public Class ObraNexTests
         Assert.Equal("2019年度", _calc.Date_Time("西暦年度", "2020/02/10"))
         Assert.Equal("令和元年", _calc.Date_Time("ggyy年", "2019/06/01"))
         Assert.Equal("not a date", _calc.Date_Time("yyyy", "not a date"))
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ja-JP")
+        Try
+            Assert.Equal("令和02年度", _calc.Date_Time("和暦年度", "2020/04/01"))
+            Assert.Equal("平成29年度", _calc.Date_Time("和暦年度", "2018/03/31"))
+            Dim value As String = "2020/02/10"
+            Assert.True(New ObraNex.SybeNorData().日付文字列("和暦年度", value))
+            Assert.Equal("令和元年度", value)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
 
         Assert.Equal("1,234円", _calc.StrSuti("円", 1234))
         Assert.Equal("00042", _calc.StrSuti("D5", 42))
@@ -70,6 +83,9 @@ Public Class ObraNexTests
         Assert.Equal(1.24, _calc.ToRoundUp(1.231, 2))
         Assert.Equal(-1.24, _calc.ToRoundUp(-1.231, 2))
         Assert.Equal(1.5, _calc.ToRoundUp(1.5, 1))
+        Assert.Equal(1.1, _calc.ToRoundUp(1.1, 2))
+        Assert.Equal(0.29, _calc.ToRoundDown(0.29, 2))
+        Assert.Equal(1.01, _calc.ToHalfAdjust(1.005, 2))
         Assert.Equal(-1.23, _calc.ToRoundDown(-1.239, 2))
         Assert.Equal(1.23, _calc.ToRoundDown(1.239, 2))
         Assert.Equal(3.0, _calc.ToHalfAdjust(2.5, 0))
@@ -144,6 +160,7 @@ Public Class ObraNexTests
     Public Sub DigitsAreCountedAndAligned()
         Assert.Equal("   1,234.5 ", _calc.SyosyKetaHyoji("1234.5", 10, 8, 2))
         Assert.Equal("abc", _calc.SyosyKetaHyoji("abc", 10, 8, 2))
+        Assert.Equal("       0   ", _calc.SyosyKetaHyoji("0", 10, 8, 2))
         Assert.Equal(4, _calc.CalcYukoketa("12.34"))
         Assert.Equal(2, _calc.CalcYukoketa("1200"))
         Assert.Equal(3, _calc.CalcYukoketa("0.05"))
@@ -176,10 +193,12 @@ Public Class ObraNexTests
         Assert.Equal("2", _calc.Function_Syukei("min", {"10", "9", "2"}, 3, "数値"))
         Assert.Equal("7", _calc.Function_Syukei("ave", {"10", "9", "2"}, 3))
         Assert.Equal("21.5", _calc.Function_Syukei("sum", {"10", "9.5", "2"}, 3))
-        Assert.Equal("2020/01/02", _calc.Function_Syukei("max", {"2019/12/31", "2020/01/02"}, 2, "日付"))
+        Dim dates As String() = {"2020/01/02", "2020/12/31", "2020/06/15"}
+        Assert.Equal({"2020/12/31", "2020/01/02"}, {_calc.Function_Syukei("max", dates, 3, "日付"), _calc.Function_Syukei("min", dates, 3, "日付")})
         Assert.Equal("2", _calc.Function_Date("month", {"2020/02/15"}, 1))
         Assert.Equal("2019/02/15", _calc.Function_Date("歩掛年月日", {"2020/02/15"}, 1))
         Assert.Equal("2019/03/01", _calc.Function_Date("歩掛年月日", {"2020/02/29"}, 1))
+        Assert.Equal("2020/07/15", _calc.Function_Date("歩掛年月日", {"2020/07/15"}, 1))
         Assert.Equal("15", _calc.Function_Date("day", {"2020/02/15"}, 1))
         Assert.Equal("1,234.50", _calc.Function_String("format$", {"1234.5", "#,##0.00"}, 2))
         Assert.Equal("3", _calc.Function_String("instr", {"1", "abcabc", "c"}, 3))

@@ -46,6 +46,7 @@ Public Class TextHelperTests
         Assert.Equal(2, _data.toknum("a,", ","))
         Assert.Equal("ac", _data.取り消し("a(b)c", "(", ")"))
         Assert.Equal("a(bc", _data.取り消し("a(bc", "(", ")"))
+        Assert.Equal("abcdef", _data.取り消し("abc<取り消し>xyz</取り消し>def", "<取り消し>", "</取り消し>"))
         Assert.Equal("abc.txt", _data.RemoveFileNameInvalidChars("a/b" & ChrW(0) & "c.txt", ObraNex.SybeNorData.ShowMessageBox.NoMessage))
     End Sub
 
@@ -110,6 +111,9 @@ Public Class TextHelperTests
         _data.日付文字列("西暦年度", value)
         Assert.Equal("2020年度", value)
         value = "2020年度"
+        _data.日付文字列("西暦年度", value)
+        Assert.Equal("2020年度", value)
+        value = " 2020/04/01"
         _data.日付文字列("西暦年度", value)
         Assert.Equal("2020年度", value)
         value = "not a date"

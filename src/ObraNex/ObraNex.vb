@@ -647,6 +647,8 @@ Public Class ObraNex
                             '0。065　066　->　0,06
                             '0。075　076　->　0,08
                             '0。085　086　->　0,08
+                            ' At 0 digits the unit is 1 and the last digit of the whole part decides a 5.
+                            Dim str単位 As String = If(int桁 = 0, "1", "0." & StrDup(int桁 - 1, "0") & "1")
                             Select Case strMoto小数部.Substring(int桁, 1)
                                 Case Is = "0"
                                     ピッタリ値 = strHaretu(0) & "." & strMoto小数部.Substring(0, int桁)
@@ -661,24 +663,24 @@ Public Class ObraNex
                                 Case Is = "5"
                                     ' On a 5, only the kept digit before it decides: odd goes up
                                     ' one unit, even stays. Later digits do not take part.
-                                    If CInt(strMoto小数部.Substring(int桁 - 1, 1)) Mod 2 = 1 Then
-                                        ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", int桁)
+                                    If CInt(If(int桁 = 0, Right(strHaretu(0), 1), strMoto小数部.Substring(int桁 - 1, 1))) Mod 2 = 1 Then
+                                        ピッタリ値 = cal_足算(strSuti, str単位, int桁)
                                     Else
                                         ピッタリ値 = strHaretu(0) & "." & strMoto小数部.Substring(0, int桁)
                                     End If
                                 Case Is = "6"
-                                    ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", int桁)
+                                    ピッタリ値 = cal_足算(strSuti, str単位, int桁)
                                 Case Is = "7"
-                                    ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", int桁)
+                                    ピッタリ値 = cal_足算(strSuti, str単位, int桁)
                                 Case Is = "8"
-                                    ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", int桁)
+                                    ピッタリ値 = cal_足算(strSuti, str単位, int桁)
                                 Case Is = "9"
-                                    ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁 - 1, "0") & "1", int桁)
+                                    ピッタリ値 = cal_足算(strSuti, str単位, int桁)
                             End Select
-                        ' Adds 9 in the first cut place and then cuts: "1.231" at 2 becomes
-                        ' "1.240", then "1.24", while "1.230" becomes "1.239", then "1.23".
+                        ' Adds 9 in every cut place and then cuts: "1.2301" at 2 becomes
+                        ' "1.2400", then "1.24", while "1.2300" becomes "1.2399", then "1.23".
                         Case Is = StrConv(LCase("切り上げ"), VbStrConv.Wide)
-                            ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁, "0") & "9", 31)
+                            ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁, "0") & StrDup(strMoto小数部.Length - int桁, "9"), 31)
                             strHaretu = Split(ピッタリ値, ".")
                             ピッタリ値 = strHaretu(0) & "." & strHaretu(1).Substring(0, int桁)
                         Case Else
@@ -1293,15 +1295,15 @@ Public Class ObraNex
     ''' <returns></returns>
     ''' '''////////////////////////////////////////////////////////////////
     Function ToRoundUp(dValue As Double, iDigits As Integer) As Double
-        Dim dCoef As Double = System.Math.Pow(10, iDigits)
+        Dim dCoef As Decimal = CDec(System.Math.Pow(10, iDigits))
         ' The sign of the cut-off part gives the direction. Positive values go to the next step up
         ' and negatives to the next step down, both away from zero: 1.231 at 2 digits gives 1.24,
         ' and -1.231 gives -1.24. A value already on a step is returned as given.
-        Dim i端数 As Double = (CDbl(dValue * dCoef) - Fix(dValue * dCoef))
+        Dim i端数 As Double = (CDbl(CDec(dValue) * dCoef) - Fix(CDec(dValue) * dCoef))
         If 0 < i端数 Then
-            Return (Int(dValue * dCoef) + 1) / dCoef
+            Return (Int(CDec(dValue) * dCoef) + 1) / dCoef
         ElseIf 0 > i端数 Then
-            Return (Fix(dValue * dCoef) - 1) / dCoef
+            Return (Fix(CDec(dValue) * dCoef) - 1) / dCoef
         Else
             Return dValue
         End If
@@ -1315,13 +1317,13 @@ Public Class ObraNex
     ''' <returns></returns>
     ''' '''////////////////////////////////////////////////////////////////
     Function ToRoundDown(dValue As Double, iDigits As Integer) As Double
-        Dim dCoef As Double = System.Math.Pow(10, iDigits)
+        Dim dCoef As Decimal = CDec(System.Math.Pow(10, iDigits))
         ' Both branches cut toward zero: -1.239 at 2 digits gives -1.23.
-        Dim i端数 As Double = CDbl(dValue * dCoef) - Fix(dValue * dCoef)
+        Dim i端数 As Double = CDbl(CDec(dValue) * dCoef) - Fix(CDec(dValue) * dCoef)
         If 0 < i端数 Then
-            Return Int(dValue * dCoef) / dCoef
+            Return Int(CDec(dValue) * dCoef) / dCoef
         ElseIf 0 > i端数 Then
-            Return Fix(dValue * dCoef) / dCoef
+            Return Fix(CDec(dValue) * dCoef) / dCoef
         Else
             Return dValue
         End If
@@ -1335,14 +1337,14 @@ Public Class ObraNex
     ''' <returns></returns>
     ''' '''////////////////////////////////////////////////////////////////
     Function ToHalfAdjust(dValue As Double, iDigits As Integer) As Double
-        Dim dCoef As Double = System.Math.Pow(10, iDigits)
+        Dim dCoef As Decimal = CDec(System.Math.Pow(10, iDigits))
         '２０１５．５．８端数処理を修正
         If dValue > 0 Then
             ' Halves go away from zero on both sides: with iDigits 0, 2.5 gives 3 and -2.5 gives
             ' -3. Zero goes to the second branch and stays 0.
-            Return Int(dValue * dCoef + 0.5) / dCoef
+            Return Int(CDec(dValue) * dCoef + 0.5D) / dCoef
         Else
-            Return Fix(dValue * dCoef - 0.5) / dCoef
+            Return Fix(CDec(dValue) * dCoef - 0.5D) / dCoef
         End If
     End Function
 #End Region
@@ -1726,7 +1728,7 @@ Public Class ObraNex
     Public Function SyosyKetaHyoji(strAtai As String, intSpace As Integer, intAtaiLength As Integer, intRightSpaces As Integer) As String
         If IsNumeric(strAtai) Then
             If CDbl(strAtai) = 0 Then
-                strAtai = "0" & Space(intRightSpaces + 1)
+                strAtai = Right(Space(intSpace) & "0", intAtaiLength) & Space(intRightSpaces + 1)
             Else
                 Dim strSyosy As String = ""
                 For i = 1 To intRightSpaces
@@ -2012,7 +2014,7 @@ Public Class ObraNex
                             If Len(strWork) = 0 Then
                                 strWork = strHikisu(i)
                             Else
-                                If Val(strHikisu(i)) > Val(strWork) Then
+                                If CDate(strHikisu(i)) > CDate(strWork) Then
                                     strWork = strHikisu(i)
                                 End If
                             End If
@@ -2044,7 +2046,7 @@ Public Class ObraNex
                             If Len(strWork) = 0 Then
                                 strWork = strHikisu(i)
                             Else
-                                If Val(strHikisu(i)) < Val(strWork) Then
+                                If CDate(strHikisu(i)) < CDate(strWork) Then
                                     strWork = strHikisu(i)
                                 End If
                             End If
@@ -2090,7 +2092,7 @@ Public Class ObraNex
                 If Month(strHikisu(0)) <= 3 Then
                     strWork = Format(DateSerial(Year(strHikisu(0)) - 1, Month(strHikisu(0)), DateAndTime.Day(strHikisu(0))), "yyyy/MM/dd")
                 Else
-                    strWork = Format(strHikisu(0), "yyyy/MM/dd")
+                    strWork = Format(CDate(strHikisu(0)), "yyyy/MM/dd")
                 End If
         End Select
         Return strWork

@@ -50,7 +50,7 @@ Public Class SybeNorData
             End If
             If strKata.Contains("年度") AndAlso Not String.IsNullOrWhiteSpace(strAtai) Then
                 If strAtai.Length > 2 Then
-                    If strAtai.Trim.Substring(strAtai.Length - 2, 2) = "年度" OrElse strAtai.Trim.Substring(strAtai.Length - 1, 1) = "年" Then
+                    If strAtai.Trim.Substring(strAtai.Trim.Length - 2, 2) = "年度" OrElse strAtai.Trim.Substring(strAtai.Trim.Length - 1, 1) = "年" Then
                         ' Converting to Narrow, then Uppercase, lets full-width input such as
                         ' "Ｈ３１年" match these spellings. The listed spellings are mapped to fixed
                         ' dates before formatting.
@@ -1456,9 +1456,9 @@ Public Class SybeNorData
         rk = str処理対象文字.IndexOf(終了文字, ri + 1)
 
         If ri >= 0 And rk >= 0 Then
-            ' The span runs from 開始文字 through the first character of 終了文字; with "(" and ")",
+            ' The span runs from 開始文字 through the whole of 終了文字; with "(" and ")",
             ' "a(b)c" becomes "ac". An unmatched start leaves the text unchanged.
-            Return str処理対象文字.Remove(ri, rk + 1 - ri)
+            Return str処理対象文字.Remove(ri, rk + 終了文字.Length - ri)
         Else
             Return str処理対象文字
         End If
