@@ -75,7 +75,7 @@ Public Class SuperProNativeApi
     ''' This uses Declare rather than DllImport, so VB's Ansi default applies. The arrays go down as
     ''' bare pointers, and the native side learns their size only from length.
     ''' </summary>
-    Public Declare Function RNBOsproQuery Lib "sx32w.dll" (ByVal packet As Byte(), ByVal address As Int16, ByVal queryString As Byte(), ByVal response As Byte(), ByRef response32 As Long, ByVal length As Int16) As Int16
+    Public Declare Function RNBOsproQuery Lib "sx32w.dll" (ByVal packet As Byte(), ByVal address As Int16, ByVal queryString As Byte(), ByVal response As Byte(), ByRef response32 As Int32, ByVal length As Int16) As Int16
 
     <DllImport("sx32w.dll", CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True, ExactSpelling:=True)> _
     Public Shared Function RNBOsproGetHardLimit(ByVal packet As Byte(), ByRef hardlimit As Int32) As Int16
@@ -132,7 +132,7 @@ Public Class SuperProNativeApi
     End Function
 
     <DllImport("sx32w.dll", CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True, ExactSpelling:=True)> _
-    Public Shared Function RNBOsproCleanup() As VariantType
+    Public Shared Function RNBOsproCleanup() As Int16
     End Function
 
     'New API for Terminal Services

@@ -97,20 +97,20 @@ Public Class SkSecurity
         ' RijndaelManaged オブジェクト
         Dim tdes As New RijndaelManaged
         Try
-            ' CryptoStream オブジェクトを作成します。
-            Dim csResult As New CryptoStream(msResult,
-                                tdes.CreateDecryptor(bytkey, bytIV), CryptoStreamMode.Read)
+            ' CryptoStream オブジェクトを作成します。(Using: 復号エラーでも変換と共に閉じる)
+            Using ictResult As ICryptoTransform = tdes.CreateDecryptor(bytkey, bytIV), csResult As New CryptoStream(msResult,
+                                ictResult, CryptoStreamMode.Read)
 
-            ' StreamReader オブジェクトを作成します。
-            Dim srResult As New StreamReader(csResult)
+                ' StreamReader オブジェクトを作成します。(Angoka と同じ既定の Encoding で読む)
+                Using srResult As New StreamReader(csResult, System.Text.Encoding.Default)
 
-            strOrg = srResult.ReadToEnd
+                    strOrg = srResult.ReadToEnd
 
-            ' StreamReader を閉じます。
-            srResult.Close()
+                    ' StreamReader を閉じます。
+                End Using
 
-            ' CryptoSteram オブジェクトを閉じます。
-            csResult.Close()
+                ' CryptoSteram オブジェクトを閉じます。
+            End Using
         Catch err As Exception
             Throw
         End Try
@@ -148,20 +148,20 @@ Public Class SkSecurity
         Dim msResult As New MemoryStream(bytCryptoData)
         Dim tdes As New RijndaelManaged
         Try
-            ' CryptoStream オブジェクトを作成します。
-            Dim csResult As New CryptoStream(msResult, _
-                                tdes.CreateDecryptor(bytkey, bytIV), CryptoStreamMode.Read)
+            ' CryptoStream オブジェクトを作成します。(Using: 復号エラーでも変換と共に閉じる)
+            Using ictResult As ICryptoTransform = tdes.CreateDecryptor(bytkey, bytIV), csResult As New CryptoStream(msResult, _
+                                ictResult, CryptoStreamMode.Read)
 
-            'StreamReader オブジェクトを作成します。
-            Dim srResult As New StreamReader(csResult)
+                'StreamReader オブジェクトを作成します。(Angoka と同じ既定の Encoding で読む)
+                Using srResult As New StreamReader(csResult, System.Text.Encoding.Default)
 
-            strOrg = srResult.ReadToEnd
+                    strOrg = srResult.ReadToEnd
 
-            ' StreamReader を閉じます。
-            srResult.Close()
+                    ' StreamReader を閉じます。
+                End Using
 
-            ' CryptoSteram オブジェクトを閉じます。
-            csResult.Close()
+                ' CryptoSteram オブジェクトを閉じます。
+            End Using
 
         Catch err As Exception
             Throw
