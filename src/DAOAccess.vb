@@ -103,7 +103,8 @@ Public Class DAOAccess
     ''' <param name="objUseType">type of the new workspace in Jet or ODBCDirect or "for all other applications"</param>
     Public Function CreateWorkspace(ByVal intWorkspace As Integer, ByVal strWorkspace As String, ByVal strUserName As String, ByVal strPassword As String, Optional ByVal objUseType As Object = 2) As Boolean
         Try
-            ' Any workspace already in this slot is replaced, not closed.
+            ' Any workspace already in this slot is closed, with its databases, before it is replaced.
+            Close_Workspace(intWorkspace)
             dao_ws(intWorkspace) = dao_en.CreateWorkspace(strWorkspace, strUserName, strPassword, objUseType)
             ' The workspace is appended to the engine's Workspaces collection as well as being
             ' held in the array.
@@ -135,14 +136,16 @@ Public Class DAOAccess
     ''' <param name="dstOption">Specifies how to move databases from one ISAM format to another</param>
     ''' <param name="srcLocale">Password of existing database and locale</param>
     Public Sub CompactDatabase(ByVal file1 As String, ByVal file2 As String, ByVal dstLocale As Object, ByVal dstOption As Object, ByVal srcLocale As Object)
-        ' A failure is logged but not rethrown, so the caller gets no signal that compacting
-        ' failed.
+        ' A failure is logged and rethrown, so the caller knows no compacted file was made.
         Try
-            dao_en.CompactDatabase(file1, file2, Missing.Value, Missing.Value, srcLocale)
+            If dstLocale Is Nothing Then dstLocale = Missing.Value
+            If dstOption Is Nothing Then dstOption = Missing.Value
+            dao_en.CompactDatabase(file1, file2, dstLocale, dstOption, srcLocale)
         Catch e As Exception
             _myEventlog.WriteEntry(e.Message, EventLogEntryType.Warning, 1, Nothing, Nothing, Nothing)
             _myFilelog.Append(e.Message, EventLogEntryType.Warning, 1)
             _myMessagelog.Show(e.Message, EventLogEntryType.Warning, 1)
+            Throw
         End Try
     End Sub
 
@@ -418,6 +421,16 @@ Public Class DAOAccess
             Throw
         End Try
     End Sub
+
+    ''' <summary>
+    ''' number of records the last Execute_Database changed
+    ''' </summary>
+    ''' <param name="intDatabase">number of all open databases</param>
+    Public ReadOnly Property Database_RecordsAffected(ByVal intDatabase As Integer) As Integer
+        Get
+            Return dao_db(intDatabase).RecordsAffected
+        End Get
+    End Property
 
     ''' <summary>
     ''' name of the database
@@ -1149,7 +1162,7 @@ Public Class DAOAccess
         Try
             If objType Is Nothing Then objType = Type.Missing
             If objValue Is Nothing Then objValue = Type.Missing
-            If objDDL Is Nothing Then objDDL = DAO.DataTypeEnum.dbText
+            If objDDL Is Nothing Then objDDL = Type.Missing
             ' Kept as the current property until Append_Properties adds it to a table.
             dao_property = dao_db(intDatabase).TableDefs(strTable).CreateProperty(strProperty, objType, objValue, objDDL)
             Return True
@@ -1337,7 +1350,8 @@ Public Class DAOAccess
             If objLockEdit IsNot Nothing AndAlso objLockEdit IsNot Type.Missing AndAlso objLockEdit = 0 Then
                 objLockEdit = Type.Missing
             End If
-            ' Any recordset already in this slot is replaced without being closed.
+            ' Any recordset already in this slot is closed before it is replaced.
+            Close_Recordset(intRecordset)
             dao_rs(intRecordset) = dao_db(intDatabase).OpenRecordset(strRecordset, objType, objOptions, objLockEdit)
             ' Registered so that Close_Database closes it through Close_Recordset.
             dao_recordset_database(intRecordset.ToString) = intDatabase.ToString
@@ -1407,8 +1421,9 @@ Public Class DAOAccess
                 dao_rs(intRecordset).Index = strIndex
             Catch e As Exception
                 ' Unlike the other members, a failure here shows the recordset number and the
-                ' stack trace in a message box. It is not written to the logs and not rethrown.
+                ' stack trace in a message box, not in the logs. It is rethrown like theirs.
                 MessageBox.Show(CStr(intRecordset) & " " & e.StackTrace.ToString)
+                Throw
             End Try
         End Set
     End Property
@@ -1783,7 +1798,7 @@ Public Class DAOAccess
     Public Sub Update_Recordset(ByVal intRecordset As Integer, Optional ByVal intUpdateType As Integer = 1, Optional ByVal blnForce As Boolean = False)
         Try
             Dim sw As DateTime = Date.Now
-            dao_rs(intRecordset).Update(1, False)
+            dao_rs(intRecordset).Update(intUpdateType, blnForce)
         Catch e As Exception
             _myEventlog.WriteEntry(e.Message, EventLogEntryType.Warning, 1, Nothing, Nothing, Nothing)
             _myFilelog.Append(e.Message, EventLogEntryType.Warning, 1)

@@ -62,6 +62,7 @@ Public Class DAOAccessTests
         Assert.Null(_dao.Database_Name(0))
 
         _dao.CompactDatabase(DbPath("a.db"), DbPath("b.db"), Nothing, Nothing, ";pwd=x")
+        Assert.Throws(Of Runtime.InteropServices.COMException)(Sub() _dao.CompactDatabase(DbPath("a.db"), DbPath("b.db"), Nothing, Nothing, ";pwd=x"))
         Assert.True(_dao.OpenDatabase(1, 1, DbPath("b.db"), False, False, ";pwd=x", "", "admin", ""))
         Assert.Equal("W1", _dao.Workspace_Name(1))
         _dao.OpenRecordset(5, 1, "T")

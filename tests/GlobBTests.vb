@@ -39,6 +39,7 @@ Public Class GlobBTests
         Assert.Equal(DBNull.Value, brabeVo.GlobB.Recordset_Field_Value(20, "BNum"))
         Assert.Equal(Date.MinValue, brabeVo.GlobB.Recordset_Field_Value(20, "DDate"))
         Assert.Equal("x", brabeVo.GlobB.Recordset_Field_Value(20, "AText"))
+        Assert.Throws(Of Runtime.InteropServices.COMException)(Sub() brabeVo.GlobB.Recordset_Field_Value(20, "AText") = "not in Edit")
         brabeVo.GlobB.Edit_Recordset(20)
         brabeVo.GlobB.Recordset_Field_Value(20, "DDate") = 45000
         brabeVo.GlobB.Update_Recordset(20)

@@ -286,8 +286,7 @@ Public Module GlobB
             End If
         End Get
         Set(value As Object)
-            ' Any exception in the setter is swallowed, so a failed write leaves the field
-            ' unchanged and gives the caller no sign.
+            ' Any exception in the setter is rethrown, so a failed write reaches the caller.
             Try
 
                 ' An empty field name gives "" here, so no Case matches and the value is written
@@ -358,6 +357,7 @@ Public Module GlobB
                 giDAO.Recordset_Field_SetValue(intRecordset, strField, value)
 
             Catch ex As Exception
+                Throw
             End Try
         End Set
     End Property

@@ -30,6 +30,7 @@ Partial Public Module ModuB
 				Next
 
 				xlBook.Close()
+				xlBook = Nothing
 
 				'	コピー先
 				xlBook = xlApp.Workbooks.Open(strNaT)
@@ -45,14 +46,18 @@ Partial Public Module ModuB
 				xlBook = Nothing
 
 			Catch ex As Exception
-
+				' A workbook that can't be opened or read gives no date, so nothing is copied over
+				' the destination; a workbook left open is closed.
+				If xlBook IsNot Nothing Then xlBook.Close()
+				xlBook = Nothing
+				Exit Sub
 			End Try
 
 			'	共用フォルダ側が、最新ならそれをコピーする
 			If dtmF >= dtmT Then
 
-				' Dates stay at DateTime.MinValue when the property is missing or unparsable, or a
-				' workbook fails to open, so matching dates still copy.
+				' Dates stay at DateTime.MinValue when the property is missing or unparsable, so
+				' matching dates still copy.
 				If CopyFile(strNaF, strNaT, True) Then
 
 					intRet = 0

@@ -28,9 +28,9 @@ Partial Public Module ModuB
                 Exit Do
             Else
                 ' Waits about one second between lock attempts, so the user is asked after roughly
-                ' five seconds.
+                ' five seconds. Timer goes back to 0 at midnight, which also ends the wait.
                 StartTime = Timer
-                Do While Timer - StartTime < 1
+                Do While Timer - StartTime < 1 And Timer >= StartTime
                     Sleep(1000)
                 Loop
             End If

@@ -147,17 +147,20 @@ Partial Public Module ModuB
             ' an existing holder is never overwritten.
             strSQL = "UPDATE Lock SET Lock.M010 = '" & strName & "' WHERE (((Lock.A000)='" & strName & "') AND ((Lock.A001)='" & strName & "') AND ((Lock.A002)='" & strName & "') AND ((Lock.A003)='" & strName & "') AND ((Lock.M010) Is Null));"
             Call Execute_Database(DB_UR, strSQL)
+            ' The update took the lock only when it changed the record, so a lock already held,
+            ' under the same name too, is not taken again.
+            Dim blnTaken As Boolean = giDAO.Database_RecordsAffected(DB_UR) <> 0
 
             Rs(DB_UR) = OpenRecordset(DB_UR, _UR, "lock")
 
             Recordset_Index(DB_UR) = "Key00"
-            ' Re-reads the record to learn whether the update took. Returns True only when M010
-            ' now holds this name, which includes a lock already held under the same name. A
-            ' missing record or any exception returns False.
+            ' Re-reads the record to learn whether the update took. Returns True only when this
+            ' update took the lock and M010 now holds this name. A missing record or any exception
+            ' returns False.
             Seek_Recordset(DB_UR, "=", ProcessName, ProcessName, ProcessName, ProcessName)
 
             If Recordset_NoMatch(DB_UR) = False Then
-                If SNull(DB_UR, "M010") = ProcessName Then
+                If blnTaken And SNull(DB_UR, "M010") = ProcessName Then
                     ret = True
                 Else
                     ret = False
@@ -269,6 +272,8 @@ Partial Public Module ModuB
                 ' Cuts the buffer at the first null; everything after it is padding.
                 GetSpecialFolder = (Left(folder, InStr(1, folder, vbNullChar) - 1))
             End If
+            ' The shell allocated the item ID list, whose address lands in mkid.cb; it is freed here.
+            Runtime.InteropServices.Marshal.FreeCoTaskMem(New IntPtr(pidl.mkid.cb))
         End If
     End Function
 

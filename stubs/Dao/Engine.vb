@@ -352,8 +352,13 @@ Namespace Microsoft.Office.Interop.Access.Dao
             Return New QueryDef(Me, queryName)
         End Function
 
+        ''' <summary>
+        ''' The number of records the last Execute changed.
+        ''' </summary>
+        Public ReadOnly Property RecordsAffected As Integer
+
         Public Sub Execute(ByVal Query As String, Optional ByVal Options As Object = Nothing)
-            Run(Query)
+            _RecordsAffected = Run(Query)
         End Sub
 
         ''' <summary>
