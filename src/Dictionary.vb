@@ -121,7 +121,8 @@ Public Class Dictionary
                     If TypeOf dic親.Item(strKey階層) Is System.Collections.Generic.Dictionary(Of String, Object) Then
 
                         Dim strKeyWord_ As String = ""
-                        If (strKeyWord.IndexOf(strKeyWordBak) + strKeyWordBak.Length) > strKeyWord.Length Then
+                        ' A path with no separator ends at this dictionary, like one ending in ",".
+                        If strKeyWord.IndexOf(strKeyWordBak) < 0 OrElse (strKeyWord.IndexOf(strKeyWordBak) + strKeyWordBak.Length) > strKeyWord.Length Then
                             '最後の「,」以降に文字列がありません。
                             strMes = "最後の「,」以降に文字列がありません。"
                             Return ""
@@ -315,8 +316,10 @@ Public Class Dictionary
                     Dim dictmp1 As New Dictionary(Of String, Object)
                     Dim dictmp2 As New Dictionary(Of String, Object)
                     dictmp1 = Item.Value
-                    ' If dic2 holds something other than a dictionary under this key, the
-                    ' conversion throws and the error is wrapped at 325. It does not return False.
+                    ' Something other than a dictionary in dic2 under this key is a difference.
+                    If Not TypeOf dic2(Item.Key) Is Dictionary(Of String, Object) Then
+                        Return False
+                    End If
                     dictmp2 = dic2(Item.Key)
                     If dictmp1.Count <> dictmp2.Count Then
                         Return False
@@ -326,8 +329,8 @@ Public Class Dictionary
                         End If
                     End If
                 ElseIf IsDate(Item.Value) Then
-                    '日付として解釈できる場合は日付として比較する
-                    If CDate(Item.Value) = CDate(dic2(Item.Key)) Then
+                    '日付として解釈できる場合は日付として比較する(dic2の値が日付でなければ不一致)
+                    If IsDate(dic2(Item.Key)) AndAlso CDate(Item.Value) = CDate(dic2(Item.Key)) Then
                     Else
                         Return False
                     End If

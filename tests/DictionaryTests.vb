@@ -54,6 +54,11 @@ Public Class DictionaryTests
         other.Remove("B")
         Assert.False(_helper.DicCompare(Sample(), other))
         Assert.False(_helper.DicCompare("[区分1]A[,1]x", "[区分1]A[,1]y"))
+        ' A date against other text, or a dictionary against text, under one key is a difference.
+        Assert.False(_helper.DicCompare(New Dictionary(Of String, Object) From {{"D", "2020/01/01"}}, New Dictionary(Of String, Object) From {{"D", "abc"}}))
+        other = Sample()
+        other("B") = "text"
+        Assert.False(_helper.DicCompare(Sample(), other))
 
         Assert.True(Global.Dictionary.DicCompareNoKeyIsSpace(New Dictionary(Of String, String) From {{"A", "1"}, {"B", ""}}, New Dictionary(Of String, String) From {{"A", " 1 "}}))
         Assert.False(Global.Dictionary.DicCompareNoKeyIsSpace(New Dictionary(Of String, String) From {{"A", "1"}}, New Dictionary(Of String, String) From {{"A", "1"}, {"C", "3"}}))

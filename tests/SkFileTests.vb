@@ -90,6 +90,14 @@ Public Class SkFileTests
         Assert.True(SpinWait.SpinUntil(Function() File.Exists(FilePath("f.txt")), 5000))
         _file.FileOperation_Asynchronous(2, FilePath("f.txt"), "")
         Assert.True(SpinWait.SpinUntil(Function() Not File.Exists(FilePath("f.txt")), 5000))
+
+        ' Each thread keeps its own paths, and a failed move is logged instead of ending the process.
+        File.WriteAllText(FilePath("g.txt"), "g")
+        _file.FileOperation_Asynchronous(0, FilePath("a.txt"), FilePath("h.txt"))
+        _file.FileOperation_Asynchronous(0, FilePath("g.txt"), FilePath("i.txt"))
+        Assert.True(SpinWait.SpinUntil(Function() File.Exists(FilePath("h.txt")) AndAlso File.Exists(FilePath("i.txt")), 5000))
+        _file.FileOperation_Asynchronous(1, FilePath("gone.txt"), FilePath("j.txt"))
+        Assert.True(SpinWait.SpinUntil(Function() New EventLog("Application").Entries.Cast(Of EventLogEntry)().Any(Function(e) e.Message.Contains(FilePath("gone.txt"))), 5000))
     End Sub
 
     <Fact>

@@ -127,6 +127,8 @@ Public Class SkFile
             Print(intFreeFileNo, strtext)
             FileClose(intFreeFileNo)
         Catch
+            ' The file is closed before the error goes on, so it is not left locked.
+            FileClose(intFreeFileNo)
             Throw
         End Try
 
@@ -155,6 +157,8 @@ Public Class SkFile
             Print(intFreeFileNo, strtext)
             FileClose(intFreeFileNo)
         Catch
+            ' The file is closed before the error goes on, so it is not left locked.
+            FileClose(intFreeFileNo)
             Throw
         End Try
 
@@ -421,30 +425,31 @@ Public Class SkFile
     End Sub
 
     ''' <summary>
-    ''' Returns as soon as the thread starts, so exceptions in the worker never reach this Try. The
-    ''' workers read mstrFromPath and mstrToPath when they run, and CopyFile reads them again on
-    ''' each attempt. Another call on the same instance can therefore change the paths an earlier
-    ''' thread uses.
+    ''' Returns as soon as the thread starts, so exceptions in the worker never reach this Try; a
+    ''' failed move or delete is written to the event log, as CopyFile writes its own. Each thread
+    ''' works on a copy of this instance made with its paths, so a later call does not change the
+    ''' paths an earlier thread uses.
     ''' </summary>
     Public Sub FileOperation_Asynchronous(ByVal intMode As Integer, ByVal strFromPath As String, ByVal strToPath As String)
         Try
             'コピー/移動元ﾌｧｲﾙと先ﾌｧｲﾙパス格納
             mstrFromPath = strFromPath
             mstrToPath = strToPath
+            Dim objOperation As SkFile = CType(MemberwiseClone(), SkFile)
 
             'ﾓｰﾄﾞで処理分岐
             Select Case intMode
                 Case 0 'コピー
-                    Dim objThread1 As New Threading.Thread(AddressOf CopyFile)
+                    Dim objThread1 As New Threading.Thread(AddressOf objOperation.CopyFile)
                     objThread1.Start()
 
                 Case 1 '移動
-                    Dim objThread2 As New Threading.Thread(AddressOf MoveFile)
+                    Dim objThread2 As New Threading.Thread(Sub() WorkerLogged(AddressOf objOperation.MoveFile))
                     objThread2.Start()
 
                 Case 2 '削除
 
-                    Dim objThread3 As New Threading.Thread(AddressOf DeleteFile)
+                    Dim objThread3 As New Threading.Thread(Sub() WorkerLogged(AddressOf objOperation.DeleteFile))
                     objThread3.Start()
             End Select
 
@@ -509,6 +514,19 @@ LOOP_WAIT:
             YLogWriter.WriteEntry("skfile:ファイルコピーのリトライ回数が3回を超えたため、処理を中断しました。", EventLogEntryType.Information)
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Runs a worker on its own thread, where an exception would end the whole process; it is
+    ''' written to the event log instead.
+    ''' </summary>
+    Private Shared Sub WorkerLogged(ByVal worker As Action)
+        Try
+            worker()
+        Catch ex As Exception
+            Dim YLogWriter As New SkLog.SKEventLog
+            YLogWriter.WriteEntry("skfile:" & Err.Number.ToString & ":" & Err.Description, EventLogEntryType.Information)
+        End Try
     End Sub
 
     Private Sub MoveFile()

@@ -42,7 +42,7 @@ Public Class SKEventLog
             End If
             ' 実行
             If EventLog.SourceExists(strSourceName, strMachineName) = False Then
-                EventLog.CreateEventSource(strSourceName, strLogName)
+                EventLog.CreateEventSource(New EventSourceCreationData(strSourceName, strLogName) With {.MachineName = strMachineName})
             End If
             Return True
         Catch ex As Exception
@@ -98,15 +98,16 @@ Public Class SKEventLog
                 strMachineName = System.Environment.MachineName
             End If
             ' EventLogインスタンス生成
-            Dim objEventLog As EventLog = New EventLog(strLogName, strMachineName, strSourceName)
-            ' ログ書込
-            If intEventID = 0 Then
-                ' StackFrame(1) names the calling method, so an entry from CopyFile reads
-                ' "CopyFile/skfile:...".
-                objEventLog.WriteEntry(New StackFrame(1).GetMethod().Name & "/" & strMessage, intType, 0)
-            Else
-                objEventLog.WriteEntry(New StackFrame(1).GetMethod().Name & "/" & strMessage, intType, intEventID)
-            End If
+            Using objEventLog As EventLog = New EventLog(strLogName, strMachineName, strSourceName)
+                ' ログ書込
+                If intEventID = 0 Then
+                    ' StackFrame(1) names the calling method, so an entry from CopyFile reads
+                    ' "CopyFile/skfile:...".
+                    objEventLog.WriteEntry(New StackFrame(1).GetMethod().Name & "/" & strMessage, intType, 0)
+                Else
+                    objEventLog.WriteEntry(New StackFrame(1).GetMethod().Name & "/" & strMessage, intType, intEventID)
+                End If
+            End Using
             Return True
         Catch ex As Win32Exception
             Return False

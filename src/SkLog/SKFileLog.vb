@@ -77,14 +77,14 @@ Public Class SKFileLog
             proc.Refresh()
 
             ' .NET Frameworkが管理しているおおよそのメモリの使用量を評価する
-            Dim totalMem As String = String.Format("GetTotalMemory={0}MB", GC.GetTotalMemory(False) / 1024 / 1000)
+            Dim totalMem As String = String.Format("GetTotalMemory={0}MB", GC.GetTotalMemory(False) / 1024 / 1024)
 
             ' プライベートバイト数
-            Dim privateByte As String = String.Format(":PrivateMemorySize64={0}MB", proc.PrivateMemorySize64 / 1024 / 1000)
+            Dim privateByte As String = String.Format(":PrivateMemorySize64={0}MB", proc.PrivateMemorySize64 / 1024 / 1024)
             '' ワーキングセット
-            Dim workingSet As String = String.Format(":WorkingSet64={0}MB", proc.WorkingSet64 / 1024 / 1000)
+            Dim workingSet As String = String.Format(":WorkingSet64={0}MB", proc.WorkingSet64 / 1024 / 1024)
             ' プロセスのメモリ仮想空間使用量
-            Dim virtualMem As String = String.Format(":VirtualMemorySize64={0}MB", proc.VirtualMemorySize64 / 1024 / 1000)
+            Dim virtualMem As String = String.Format(":VirtualMemorySize64={0}MB", proc.VirtualMemorySize64 / 1024 / 1024)
 
             Return headerStr + totalMem + privateByte + workingSet + virtualMem
 
@@ -145,6 +145,13 @@ Public Class SKFileLog
 
             ' 非ページ プールにコミットされているメモリの大きさ
             Dim nPoolNonpagedBytes As Double = pc5.NextValue / 1024 / 1024
+
+            ' カウンタを解放する
+            pc1.Dispose()
+            pc2.Dispose()
+            pc3.Dispose()
+            pc4.Dispose()
+            pc5.Dispose()
 
             msg.Append(String.Format(":コミット最大サイズ(物理メモリ量＋ページング ファイル サイズ)={0}MB", nCommitLimit.ToString("0.00")))
             msg.Append(String.Format(":コミット済みサイズ={0}MB", nCommittedBytes.ToString("0.00")))
