@@ -11,6 +11,8 @@ Public Class ObraNexTests
         Assert.Equal("3.75", _calc.cal_足算("1.25", "2.5", 2))
         Assert.Equal("1000.1", _calc.cal_足算("999.99", "0.11", 1))
         Assert.Equal("42.", _calc.cal_足算("12", "30", 0))
+        Assert.Equal("-3.75", _calc.cal_足算("-1.25", "-2.5", 2))
+        Assert.Equal("1.25", _calc.cal_足算("1.5", "-0.25", 2))
     End Sub
 
     <Fact>
@@ -31,6 +33,8 @@ Public Class ObraNexTests
         Assert.Equal("0.02", _calc.cal_端数処理("jis四捨五入", "0.015", 2))
         Assert.Equal("0.02", _calc.cal_端数処理("JIS四捨五入", "0.025", 2))
         Assert.Equal("0.03", _calc.cal_端数処理("JIS四捨五入", "0.026", 2))
+        Assert.Equal("-0.03", _calc.cal_端数処理("JIS四捨五入", "-0.026", 2))
+        Assert.Equal("-1.24", _calc.cal_端数処理("切り上げ", "-1.231", 2))
         Assert.Equal({"3.", "2.", "4."}, {"2.6", "2.5", "3.5"}.Select(Function(v) _calc.cal_端数処理("JIS四捨五入", v, 0)).ToArray())
         Assert.Equal("12", _calc.cal_端数処理("切り捨て", "12", 2))
         Assert.StartsWith("指定の処理は未作製です", _calc.cal_端数処理("unknown", "1.5", 0))
@@ -154,6 +158,8 @@ Public Class ObraNexTests
         Assert.Equal(123.5, _calc.HasuSyori("", "四捨五入", 4, 123.456))
         Assert.Equal(12000.0, _calc.HasuSyori("", "四捨五入", 2, 12345.0))
         Assert.Equal(-12000.0, _calc.HasuSyori("", "四捨五入", 2, -12345.0))
+        Assert.Equal(0.046, _calc.HasuSyori("", "四捨五入", 2, 0.0456))
+        Assert.Equal(-0.046, _calc.HasuSyori("", "四捨五入", 2, -0.0456))
     End Sub
 
     <Fact>

@@ -91,6 +91,8 @@ Public Class TextHelperTests
         Assert.Equal("k=v", _data.PrmSet("", New Dictionary(Of String, String) From {{"k", "v"}}, ";"))
         Assert.Equal("1", _data.PrmGet("Key=1;", "key", ";", False))
         Assert.Equal("1=2", _data.PrmGet("式=1=2;", "式"))
+        Assert.Equal("1", _data.PrmGet("a　=1;b =2", "a"))
+        Assert.Equal("a=1;b=2", _data.PrmSet("a=1", "b=2;;", ";"))
     End Sub
 
     <Fact>
@@ -116,6 +118,9 @@ Public Class TextHelperTests
         value = " 2020/04/01"
         _data.日付文字列("西暦年度", value)
         Assert.Equal("2020年度", value)
+        value = " 1 "
+        _data.日付文字列("西暦年度", value)
+        Assert.Equal("", value)
         value = "not a date"
         _data.日付文字列("和暦年月日２", value)
         Assert.Equal("　年　月　日", value)

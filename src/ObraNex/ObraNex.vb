@@ -120,7 +120,10 @@ Public Class ObraNex
             ' UseShellExecute must be False for RedirectStandardOutput to work.
             p.UseShellExecute = False
             '起動
-            Dim strTemp As String = System.Diagnostics.Process.Start(p).StandardOutput.ReadToEnd()
+            Dim strTemp As String
+            Using objProcess As System.Diagnostics.Process = System.Diagnostics.Process.Start(p)
+                strTemp = objProcess.StandardOutput.ReadToEnd()
+            End Using
             strTemp = Replace(strTemp, "(", "")
             strTemp = Replace(strTemp, ")", "")
             strTemp = Replace(strTemp, "'", "")
@@ -369,6 +372,12 @@ Public Class ObraNex
     '''    '''////////////////////////////////////////////////////////////////
     Function cal_足算(str被加算 As String, str加算 As String, int指定_小数位桁 As Integer) As String
         Try
+            ' A "-" on one operand only subtracts the magnitudes; on both, the sum keeps the "-".
+            If str被加算.StartsWith("-") <> str加算.StartsWith("-") Then
+                If str被加算.StartsWith("-") Then Return cal_減算(str加算, str被加算.Substring(1), int指定_小数位桁)
+                Return cal_減算(str被加算, str加算.Substring(1), int指定_小数位桁)
+            End If
+            Dim str符号 As String = If(str被加算.StartsWith("-"), "-", "")
             Dim i小数位桁 As Integer
 
             ' Alignment gives both strings the same length and the same number of decimals and
@@ -421,7 +430,7 @@ Public Class ObraNex
                 End If
             End If
 
-            Return str答え
+            Return str符号 & str答え
         Catch ex As Exception
             Throw
         End Try
@@ -648,7 +657,8 @@ Public Class ObraNex
                             '0。075　076　->　0,08
                             '0。085　086　->　0,08
                             ' At 0 digits the unit is 1 and the last digit of the whole part decides a 5.
-                            Dim str単位 As String = If(int桁 = 0, "1", "0." & StrDup(int桁 - 1, "0") & "1")
+                            ' The unit takes the value's sign, so a negative value moves away from 0.
+                            Dim str単位 As String = If(strSuti.StartsWith("-"), "-", "") & If(int桁 = 0, "1", "0." & StrDup(int桁 - 1, "0") & "1")
                             Select Case strMoto小数部.Substring(int桁, 1)
                                 Case Is = "0"
                                     ピッタリ値 = strHaretu(0) & "." & strMoto小数部.Substring(0, int桁)
@@ -678,9 +688,10 @@ Public Class ObraNex
                                     ピッタリ値 = cal_足算(strSuti, str単位, int桁)
                             End Select
                         ' Adds 9 in every cut place and then cuts: "1.2301" at 2 becomes
-                        ' "1.2400", then "1.24", while "1.2300" becomes "1.2399", then "1.23".
+                        ' "1.2400", then "1.24", while "1.2300" becomes "1.2399", then "1.23". The 9s take
+                        ' the value's sign, so "-1.2301" becomes "-1.24".
                         Case Is = StrConv(LCase("切り上げ"), VbStrConv.Wide)
-                            ピッタリ値 = cal_足算(strSuti, "0." & StrDup(int桁, "0") & StrDup(strMoto小数部.Length - int桁, "9"), 31)
+                            ピッタリ値 = cal_足算(strSuti, If(strSuti.StartsWith("-"), "-", "") & "0." & StrDup(int桁, "0") & StrDup(strMoto小数部.Length - int桁, "9"), 31)
                             strHaretu = Split(ピッタリ値, ".")
                             ピッタリ値 = strHaretu(0) & "." & strHaretu(1).Substring(0, int桁)
                         Case Else
@@ -1799,6 +1810,11 @@ Public Class ObraNex
                         intketa = 0 - (Len(CStr(Val(objectSuti))) - intYuukou)
                     End If
                 End If
+            End If
+            ' Below 1 the zeros after the point are not significant: 0.05 with 2 gives intketa 3.
+            If Fix(Val(objectSuti)) = 0 AndAlso InStr(CStr(Val(objectSuti)), ".") > 0 Then
+                Dim str小数部 As String = Mid(CStr(Val(objectSuti)), InStr(CStr(Val(objectSuti)), ".") + 1)
+                intketa = intYuukou + str小数部.Length - str小数部.TrimStart("0"c).Length
             End If
             '----------------------------------------------------------------------------------------------------
             Return HasuSyori(strSyori, intketa, objectSuti)

@@ -74,7 +74,7 @@ Public Class StringConvert
         ReturnMoji = _
             System.Text.RegularExpressions.Regex.Replace( _
                 TargetMoji, _
-                "[-.0-9a-zA-z]+", New System.Text.RegularExpressions.MatchEvaluator(AddressOf Zenkaku))
+                "[-.0-9a-zA-Z]+", New System.Text.RegularExpressions.MatchEvaluator(AddressOf Zenkaku))
         Return ReturnMoji
     End Function
     ''' <summary>

@@ -49,7 +49,7 @@ Public Class SybeNorData
                 strAtai = ""
             End If
             If strKata.Contains("年度") AndAlso Not String.IsNullOrWhiteSpace(strAtai) Then
-                If strAtai.Length > 2 Then
+                If strAtai.Trim.Length > 2 Then
                     If strAtai.Trim.Substring(strAtai.Trim.Length - 2, 2) = "年度" OrElse strAtai.Trim.Substring(strAtai.Trim.Length - 1, 1) = "年" Then
                         ' Converting to Narrow, then Uppercase, lets full-width input such as
                         ' "Ｈ３１年" match these spellings. The listed spellings are mapped to fixed
@@ -524,7 +524,8 @@ Public Class SybeNorData
 
             Do While strMoijiretu.IndexOf(" =", i + 1) > -1 OrElse strMoijiretu.IndexOf("　=", i + 1) > -1
 
-                If strMoijiretu.IndexOf(" =", i + 1) > -1 Then
+                ' The nearer marker is taken, so a later half-width one does not skip a full-width one.
+                If strMoijiretu.IndexOf(" =", i + 1) > -1 AndAlso (strMoijiretu.IndexOf("　=", i + 1) = -1 OrElse strMoijiretu.IndexOf(" =", i + 1) < strMoijiretu.IndexOf("　=", i + 1)) Then
                     ' Both markers are two characters long, so +2 points at the start of the
                     ' value.
                     i = strMoijiretu.IndexOf(" =", i + 1) + 2
@@ -716,9 +717,9 @@ Public Class SybeNorData
         Return PrmSet(strMoijiretu, dicFlag, ";")
     End Function
     ''' <summary>
-    ''' Every piece goes into the dictionary, including an empty one after a trailing delimiter. The
-    ''' key is trimmed and the value is everything after the first "=". A piece without "=" gets the
-    ''' whole piece as both key and value, and a repeated key throws.
+    ''' Every non-blank piece goes into the dictionary, so a trailing or doubled delimiter adds
+    ''' nothing. The key is trimmed and the value is everything after the first "=". A piece without
+    ''' "=" gets the whole piece as both key and value, and a repeated key throws.
     ''' </summary>
     Public Function PrmSet(ByVal strMoijiretu As String, ByVal strAtai As String, ByVal strDelimita As String) As String
         Dim dicFlag As New Dictionary(Of String, String)
@@ -726,7 +727,9 @@ Public Class SybeNorData
         Dim ary As String() = Split(strAtai, strDelimita)
 
         For Each b As String In ary
-            dicFlag.Add(Trim(Split(b, "=")(0)), Mid(b, InStr(b, "=") + 1))
+            If Not String.IsNullOrWhiteSpace(b) Then
+                dicFlag.Add(Trim(Split(b, "=")(0)), Mid(b, InStr(b, "=") + 1))
+            End If
         Next
 
 
