@@ -97,8 +97,18 @@ Public Class SkFileTests
         _file.FileOperation_Asynchronous(0, FilePath("g.txt"), FilePath("i.txt"))
         Assert.True(SpinWait.SpinUntil(Function() File.Exists(FilePath("h.txt")) AndAlso File.Exists(FilePath("i.txt")), 5000))
         _file.FileOperation_Asynchronous(1, FilePath("gone.txt"), FilePath("j.txt"))
-        Assert.True(SpinWait.SpinUntil(Function() New EventLog("Application").Entries.Cast(Of EventLogEntry)().Any(Function(e) e.Message.Contains(FilePath("gone.txt"))), 5000))
+        Assert.True(SpinWait.SpinUntil(Function() Logged(FilePath("gone.txt")), 5000))
     End Sub
+
+    Private Shared Function Logged(text As String) As Boolean
+        ' Other tests write to the same log at the same time: until it exists, or while an entry is
+        ' half written, Mono's local log can't be read, so the poll tries again.
+        Try
+            Return New EventLog("Application").Entries.Cast(Of EventLogEntry)().Any(Function(e) e.Message.Contains(text))
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
 
     <Fact>
     Public Sub ApplicationDataPathAndIniFiles()
