@@ -463,8 +463,7 @@ Public Class DAOAccess
             Dim listItems As New List(Of Models.dbTableDef)
             For Each dao_tabledef In dao_db(intDatabase).TableDefs
                 ' Only the name is passed for each table.
-                Dim l_itm As New Models.dbTableDef(dao_tabledef.Name)
-                listItems.Add(l_itm)
+                listItems.Add(New Models.dbTableDef(dao_tabledef.Name))
             Next
             Return listItems
         End Get
@@ -1638,7 +1637,6 @@ Public Class DAOAccess
     ''' <param name="objKey13">key 13 for search in index</param>
     Public Sub Seek_Recordset(ByVal intRecordset As Integer, ByVal strComparison As String, ByVal objKey1 As Object, Optional ByVal objKey2 As Object = Nothing, Optional ByVal objKey3 As Object = Nothing, Optional ByVal objKey4 As Object = Nothing, Optional ByVal objKey5 As Object = Nothing, Optional ByVal objKey6 As Object = Nothing, Optional ByVal objKey7 As Object = Nothing, Optional ByVal objKey8 As Object = Nothing, Optional ByVal objKey9 As Object = Nothing, Optional ByVal objKey10 As Object = Nothing, Optional ByVal objKey11 As Object = Nothing, Optional ByVal objKey12 As Object = Nothing, Optional ByVal objKey13 As Object = Nothing)
         Try
-            Dim sw As DateTime = Date.Now
             ' A .NET Long is marshalled as a 64-bit variant, so the first key is narrowed to a
             ' 32-bit Integer first. Only objKey1 is converted. A value outside the Integer range
             ' raises OverflowException, which is logged and rethrown.
@@ -1797,7 +1795,6 @@ Public Class DAOAccess
     ''' <returns></returns>
     Public Sub Update_Recordset(ByVal intRecordset As Integer, Optional ByVal intUpdateType As Integer = 1, Optional ByVal blnForce As Boolean = False)
         Try
-            Dim sw As DateTime = Date.Now
             dao_rs(intRecordset).Update(intUpdateType, blnForce)
         Catch e As Exception
             _myEventlog.WriteEntry(e.Message, EventLogEntryType.Warning, 1, Nothing, Nothing, Nothing)
@@ -1828,7 +1825,6 @@ Public Class DAOAccess
     ''' <param name="intRecordset">index of Recordset</param>
     Public Sub Delete_Recordset(ByVal intRecordset As Integer)
         Try
-            Dim sw As DateTime = Date.Now
             ' The deleted record stays current until a move, so move before reading fields again.
             dao_rs(intRecordset).Delete()
         Catch e As Exception

@@ -1,6 +1,6 @@
 Namespace Models
 ''' <summary>
-''' データベースのテーブル定義クラス（モック）
+''' データベースのテーブル定義クラス
 ''' Access連携用
 ''' </summary>
 Public Class dbTableDef

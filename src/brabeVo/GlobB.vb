@@ -168,11 +168,7 @@ Public Module GlobB
     ''' </summary>
     Function OpenDatabase(ByVal intDatabase As Integer, ByVal intWorkspace As Integer, ByVal strDatabase As String, Optional ByVal objOptions As Boolean = False, Optional ByVal objReadOnly As Boolean = False, Optional ByVal objConnect As String = Nothing) As OleDbConnection
 
-        Dim Obj_Db_Wk As OleDbConnection
-
         Try
-
-            Obj_Db_Wk = Nothing
 
             ' The login passed along is MdwName, USERN and USERP, so MdwName must be set before
             ' the first open.
@@ -185,7 +181,7 @@ Public Module GlobB
             Throw
         End Try
 
-        Return Obj_Db_Wk
+        Return Nothing
     End Function
 
 
@@ -249,12 +245,11 @@ Public Module GlobB
     Function OpenRecordset(ByVal intRecordset As Integer, ByVal intDatabase As Integer, ByVal strRecordset As String,
                            Optional ByVal objType As DAO.RecordsetTypeEnum = Nothing, Optional ByVal objOptions As Object = Nothing,
                            Optional ByVal objLockEdit As Integer = Nothing) As DAO.Recordset
-        Dim Obj_Rs_Wk As DAO.Recordset = Nothing
         If giDAO.OpenRecordset(intRecordset, intDatabase, strRecordset, objType, objOptions, objLockEdit) = True Then
         Else
             MessageBox.Show(strRecordset & " OpenRecordset できません。", "確認", MessageBoxButtons.OK)
         End If
-        Return Obj_Rs_Wk
+        Return Nothing
     End Function
 
     Sub Close_Recordset(ByVal intRecordset As Integer)
@@ -376,14 +371,14 @@ Public Module GlobB
     '''</summary>
     ReadOnly Property Recordset_EOF(ByVal intRecordset As Integer) As Boolean
         Get
-            Return Convert.ToBoolean(giDAO.Recordset_EOF(intRecordset))
+            Return giDAO.Recordset_EOF(intRecordset)
         End Get
     End Property
 
 
     ReadOnly Property Recordset_NoMatch(ByVal intRecordset As Integer, Optional ByVal SQL_Dataset As Boolean = False) As Boolean
         Get
-            Return Convert.ToBoolean(giDAO.Recordset_NoMatch(intRecordset))
+            Return giDAO.Recordset_NoMatch(intRecordset)
         End Get
     End Property
 
@@ -464,7 +459,7 @@ Public Module GlobB
 
     ReadOnly Property Recordset_Updatable(ByVal intRecordset As Integer) As Boolean
         Get
-            Return Convert.ToBoolean(giDAO.Recordset_Updatable(intRecordset))
+            Return giDAO.Recordset_Updatable(intRecordset)
         End Get
     End Property
 
@@ -478,9 +473,9 @@ Public Module GlobB
             If giDAO.Recordset_Updatable(intRecordset) = True Then
                 giDAO.Update_Recordset(intRecordset, 1, False)
             Else
-                ' This always gives -1. It overwrites any earlier Erc, whereas the Catch branch
-                ' keeps an earlier nonzero code.
-                Erc = IIf(True, -1, 0)
+                ' This overwrites any earlier Erc, whereas the Catch branch keeps an earlier
+                ' nonzero code.
+                Erc = -1
             End If
         Catch ex As Exception
             If Erc = 0 Then Erc = Err.Number
@@ -542,8 +537,6 @@ Public Module GlobB
 
     ReadOnly Property Database_Containers(ByVal intDatabase As Integer) As DAO.Containers
         Get
-            Database_Containers = Nothing
-
             Database_Containers = giDAO.Database_Containers(intDatabase)
 
         End Get
@@ -594,9 +587,7 @@ Public Module GlobB
 
     Property SystemDB() As String
         Get
-            SystemDB = ""
-            ' Convert.ToString turns Nothing into "", so this getter never returns Nothing.
-            SystemDB = Convert.ToString(giDAO.SystemDB)
+            SystemDB = giDAO.SystemDB
         End Get
         Set(ByVal value As String)
             giDAO.SystemDB = value

@@ -115,32 +115,32 @@ Partial Public Module ModuB
                     objFile1 = objSystemFile.GetFile(strFile1)
                     objFile2 = objSystemFile.GetFile(strFile2)
                     If objFile1.DateLastModified = objFile2.DateLastModified Then
-                        ' IIf(True, -1, 0) always gives -1, the same value as a Visual Basic True.
-                        iRtn = IIf(True, -1, 0)
+                        ' -1 always gives -1, the same value as a Visual Basic True.
+                        iRtn = -1
                     End If
                 Case "File_DateLastCompare_<"
                     objFile1 = objSystemFile.GetFile(strFile1)
                     objFile2 = objSystemFile.GetFile(strFile2)
                     If objFile1.DateLastModified < objFile2.DateLastModified Then
-                        iRtn = IIf(True, -1, 0)
+                        iRtn = -1
                     End If
                 Case "File_DateLastCompare_>"
                     objFile1 = objSystemFile.GetFile(strFile1)
                     objFile2 = objSystemFile.GetFile(strFile2)
                     If objFile1.DateLastModified > objFile2.DateLastModified Then
-                        iRtn = IIf(True, -1, 0)
+                        iRtn = -1
                     End If
                 Case "File_DateLastCompare_<="
                     objFile1 = objSystemFile.GetFile(strFile1)
                     objFile2 = objSystemFile.GetFile(strFile2)
                     If objFile1.DateLastModified <= objFile2.DateLastModified Then
-                        iRtn = IIf(True, -1, 0)
+                        iRtn = -1
                     End If
                 Case "File_DateLastCompare_>="
                     objFile1 = objSystemFile.GetFile(strFile1)
                     objFile2 = objSystemFile.GetFile(strFile2)
                     If objFile1.DateLastModified >= objFile2.DateLastModified Then
-                        iRtn = IIf(True, -1, 0)
+                        iRtn = -1
                     End If
                 Case "File_VersionCompare_="
                     Dim oFileVersionInfo1 As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFile1)
@@ -152,35 +152,35 @@ Partial Public Module ModuB
                         ' versions satisfy the named relation.
                         Exit Select
                     End If
-                    iRtn = IIf(True, -1, 0)
+                    iRtn = -1
                 Case "File_VersionCompare_<"
                     Dim oFileVersionInfo1 As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFile1)
                     Dim oFileVersionInfo2 As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFile2)
                     If FileVersionToString(Convert.ToString(oFileVersionInfo1.ProductVersion)) >= FileVersionToString(Convert.ToString(oFileVersionInfo2.ProductVersion)) Then
                         Exit Select
                     End If
-                    iRtn = IIf(True, -1, 0)
+                    iRtn = -1
                 Case "File_VersionCompare_>"
                     Dim oFileVersionInfo1 As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFile1)
                     Dim oFileVersionInfo2 As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFile2)
                     If FileVersionToString(Convert.ToString(oFileVersionInfo1.ProductVersion)) <= FileVersionToString(Convert.ToString(oFileVersionInfo2.ProductVersion)) Then
                         Exit Select
                     End If
-                    iRtn = IIf(True, -1, 0)
+                    iRtn = -1
                 Case "File_VersionCompare_<="
                     Dim oFileVersionInfo1 As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFile1)
                     Dim oFileVersionInfo2 As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFile2)
                     If FileVersionToString(Convert.ToString(oFileVersionInfo1.ProductVersion)) > FileVersionToString(Convert.ToString(oFileVersionInfo2.ProductVersion)) Then
                         Exit Select
                     End If
-                    iRtn = IIf(True, -1, 0)
+                    iRtn = -1
                 Case "File_VersionCompare_>="
                     Dim oFileVersionInfo1 As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFile1)
                     Dim oFileVersionInfo2 As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFile2)
                     If FileVersionToString(Convert.ToString(oFileVersionInfo1.ProductVersion)) < FileVersionToString(Convert.ToString(oFileVersionInfo2.ProductVersion)) Then
                         Exit Select
                     End If
-                    iRtn = IIf(True, -1, 0)
+                    iRtn = -1
                 Case Else
                     ' An unknown mode is passed to Program_Check and the function returns 0.
                     Program_Check("予期しない select 文です。[ctumodu.bas] 14 (filesystemobject) strmode = " & strMode)

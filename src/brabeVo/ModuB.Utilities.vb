@@ -15,7 +15,7 @@ Partial Public Module ModuB
         Dim strMsg As String = ""
 
         ' Starts as -1 so that, if the lock is never taken, the dialog below still runs.
-        Act = IIf(True, -1, 0)
+        Act = -1
 
         I = 0
         Do While I < 5
@@ -112,14 +112,13 @@ Partial Public Module ModuB
 
         Dim strRtcLenstr As String
 
-        strRtcLenstr = ""
         strRtcLenstr = strTxt
         ' Cuts one character at a time from the end, e.g. "ABCDE" with intLen 3 gives "ABC".
         Do While Len(strRtcLenstr) > intLen
             strRtcLenstr = Left(strRtcLenstr, Len(strRtcLenstr) - 1)
             ' Only ever set here, never cleared, so the caller must reset lngErc to 0 before
             ' calling.
-            lngErc = IIf(True, -1, 0)
+            lngErc = -1
         Loop
 
         Lenstr = strRtcLenstr
@@ -170,7 +169,7 @@ Partial Public Module ModuB
 
     End Function
 
-    Public Sub AddLog(ByVal ix0 As Integer, _
+    Public Sub AddLog(ByVal intRecordset As Integer, _
                      ByVal L000 As Integer, _
                      ByRef L001 As Integer, _
                      ByVal A010 As String, _
@@ -190,22 +189,22 @@ Partial Public Module ModuB
             ' Clears any earlier error so that only this attempt decides whether to retry.
             Err.Clear()
             '新しいレコードを作る
-            Call AddNew_Recordset(ix0, intErc, 0, strMsg)
-            Call set_Recordset_Field_Value(ix0, "L000", False, L000)
+            Call AddNew_Recordset(intRecordset, intErc, 0, strMsg)
+            Call set_Recordset_Field_Value(intRecordset, "L000", False, L000)
             ' L001 is ByRef and advances on every attempt, so a retried record gets a new number.
             L001 = L001 + 1
-            Call set_Recordset_Field_Value(ix0, "L001", False, L001)
-            Call set_Recordset_Field_Value(ix0, "I000", False, -1)
-            Call set_Recordset_Field_Value(ix0, "D000", False, Date.Now)
+            Call set_Recordset_Field_Value(intRecordset, "L001", False, L001)
+            Call set_Recordset_Field_Value(intRecordset, "I000", False, -1)
+            Call set_Recordset_Field_Value(intRecordset, "D000", False, Date.Now)
             ' Text is cut to the column size without a dialog, because intDsp is 0.
-            Call set_Recordset_Field_Value(ix0, "A010", False, Lenstr(A010, get_Recordset_Fields_Size(ix0, "A010"), intErc, 0, strMsg))
-            Call set_Recordset_Field_Value(ix0, "A011", False, Lenstr(A011, get_Recordset_Fields_Size(ix0, "A011"), intErc, 0, strMsg))
-            Call set_Recordset_Field_Value(ix0, "A012", False, Lenstr(A012, get_Recordset_Fields_Size(ix0, "A012"), intErc, 0, strMsg))
+            Call set_Recordset_Field_Value(intRecordset, "A010", False, Lenstr(A010, get_Recordset_Fields_Size(intRecordset, "A010"), intErc, 0, strMsg))
+            Call set_Recordset_Field_Value(intRecordset, "A011", False, Lenstr(A011, get_Recordset_Fields_Size(intRecordset, "A011"), intErc, 0, strMsg))
+            Call set_Recordset_Field_Value(intRecordset, "A012", False, Lenstr(A012, get_Recordset_Fields_Size(intRecordset, "A012"), intErc, 0, strMsg))
 
-            Call set_Recordset_Field_Value(ix0, "I001", False, I001)
-            Call set_Recordset_Field_Value(ix0, "M010", False, M010)
-            Call set_Recordset_Field_Value(ix0, "M011", False, M011)
-            Call Update_Recordset(ix0, intErc, 0, strMsg)
+            Call set_Recordset_Field_Value(intRecordset, "I001", False, I001)
+            Call set_Recordset_Field_Value(intRecordset, "M010", False, M010)
+            Call set_Recordset_Field_Value(intRecordset, "M011", False, M011)
+            Call Update_Recordset(intRecordset, intErc, 0, strMsg)
             ' Rebuilds the whole record and tries again only for these error numbers.
             Restart = (Err.Number = 3022 Or Err.Number = 3218 Or Err.Number = 3260)
         Loop

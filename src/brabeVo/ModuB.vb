@@ -209,9 +209,9 @@ Partial Public Module ModuB
     End Sub
 
     Public Sub Main_MainSub(ByVal frm As Object, ByVal strNaF As String, ByVal strNaT As String, ByVal int0 As Integer, ByRef M000 As Integer, ByRef M001 As Integer, ByRef intRet As Integer, ByRef strFile As String, ByRef intAct As MsgBoxResult)
-        Dim st1 As String = ""
-        Dim vt1 As Date = New Date(0)
-        Dim vt2 As Date = New Date(0)
+        Dim strLastModified As String = ""
+        Dim dtmCtp As Date = New Date(0)
+        Dim dtmCtpUser As Date = New Date(0)
 
         Dim strA As String
         Dim strB As String
@@ -245,14 +245,14 @@ Partial Public Module ModuB
                             ' strFile is ByRef and is left holding the last path examined, not the
                             ' copied file.
                             strFile = Act_Path & "CTP.DAT"
-                            If FileSystemObject("File_DateLastModified", strFile, st1) = -1 Then
+                            If FileSystemObject("File_DateLastModified", strFile, strLastModified) = -1 Then
                                 ' The date text is parsed with the current culture. Text it cannot
                                 ' read raises FormatException, which is not caught here.
-                                vt1 = Convert.ToDateTime(st1)
+                                dtmCtp = Convert.ToDateTime(strLastModified)
                                 strFile = Act_Path & "CTP" & ProCode.ToString("D6") & ".DAT"
-                                If FileSystemObject("File_DateLastModified", strFile, st1) = -1 Then
-                                    vt2 = Convert.ToDateTime(st1)
-                                    If vt1 > vt2 Then
+                                If FileSystemObject("File_DateLastModified", strFile, strLastModified) = -1 Then
+                                    dtmCtpUser = Convert.ToDateTime(strLastModified)
+                                    If dtmCtp > dtmCtpUser Then
                                         Call DeleteFile(Act_Path & "CTP" & ProCode.ToString("D6") & ".DAT")
                                     End If
                                 End If
@@ -285,7 +285,7 @@ Reply:
                     End If
 
                 Else
-                    intRet = CInt(IIf(True, -1, 0))
+                    intRet = -1
                 End If
 ReplyCheck:
                 '単独でコピーを行った際、ファイルが見つかりません(1223)の場合
@@ -317,12 +317,12 @@ ReplyCheck:
                     If FileExist(Act_Path & "CTP" & ProCode.ToString("D6") & ".DAT") Then
                         If FileExist(Act_Path & "CTP.DAT") Then
                             strFile = Act_Path & "CTP.DAT"
-                            If FileSystemObject("File_DateLastModified", strFile, st1) = -1 Then
-                                vt1 = Convert.ToDateTime(st1)
+                            If FileSystemObject("File_DateLastModified", strFile, strLastModified) = -1 Then
+                                dtmCtp = Convert.ToDateTime(strLastModified)
                                 strFile = Act_Path & "CTP" & ProCode.ToString("D6") & ".DAT"
-                                If FileSystemObject("File_DateLastModified", strFile, st1) = -1 Then
-                                    vt2 = Convert.ToDateTime(st1)
-                                    If vt1 > vt2 Then
+                                If FileSystemObject("File_DateLastModified", strFile, strLastModified) = -1 Then
+                                    dtmCtpUser = Convert.ToDateTime(strLastModified)
+                                    If dtmCtp > dtmCtpUser Then
                                         Call DeleteFile(Act_Path & "CTP" & ProCode.ToString("D6") & ".DAT")
                                     End If
                                 End If
