@@ -33,57 +33,57 @@ Public Class ObraNex
             strOrg単位 = StrConv(StrConv(strOrg単位, VbStrConv.Wide), VbStrConv.Uppercase).Trim
 
             Dim isれんかん As Boolean = True
-            Dim val值 As Decimal = CDec(strOrg値)
+            Dim dec値 As Decimal = CDec(strOrg値)
             Select Case strDest単位
                 Case Is = "Ｍ"
                     Select Case strOrg単位
                         Case Is = "ＣＭ"
                             ' Decimal division keeps the digits exact: 150 CM gives 1.5 M.
                             ' ToString uses the current culture.
-                            strDest値 = (val值 / 100).ToString
+                            strDest値 = (dec値 / 100).ToString
                         Case Is = "ＭＭ"
-                            strDest値 = (val值 / 1000).ToString
+                            strDest値 = (dec値 / 1000).ToString
                         Case Else
                             isれんかん = False
                     End Select
                 Case Is = "ＣＭ"
                     Select Case strOrg単位
                         Case Is = "Ｍ"
-                            strDest値 = (val值 * 100).ToString
+                            strDest値 = (dec値 * 100).ToString
                         Case Is = "ＭＭ"
-                            strDest値 = (val值 / 10).ToString
+                            strDest値 = (dec値 / 10).ToString
                         Case Else
                             isれんかん = False
                     End Select
                 Case Is = "ＭＭ"
                     Select Case strOrg単位
                         Case Is = "Ｍ"
-                            strDest値 = (val值 * 1000).ToString
+                            strDest値 = (dec値 * 1000).ToString
                         Case Is = "ＣＭ"
-                            strDest値 = (val值 * 10).ToString
+                            strDest値 = (dec値 * 10).ToString
                         Case Else
                             isれんかん = False
                     End Select
                 Case Is = "Ｇ"
                     Select Case strOrg単位
                         Case Is = "ＫＧ"
-                            strDest値 = (val值 * 1000).ToString
+                            strDest値 = (dec値 * 1000).ToString
                         Case Else
                             isれんかん = False
                     End Select
                 Case Is = "ＫＧ"
                     Select Case strOrg単位
                         Case Is = "Ｇ"
-                            strDest値 = (val值 / 1000).ToString
+                            strDest値 = (dec値 / 1000).ToString
                         Case Is = "Ｔ"
-                            strDest値 = (val值 * 1000).ToString
+                            strDest値 = (dec値 * 1000).ToString
                         Case Else
                             isれんかん = False
                     End Select
                 Case Is = "Ｔ"
                     Select Case strOrg単位
                         Case Is = "ＫＧ"
-                            strDest値 = (val值 / 1000).ToString
+                            strDest値 = (dec値 / 1000).ToString
                         Case Else
                             isれんかん = False
                     End Select
@@ -175,8 +175,7 @@ Public Class ObraNex
             '被乗数と乗数とで桁をそろえる（この方が早い）
             Call cal_小数位と桁をそろえる(str被乗数, str乗数, i小数位桁)
             '答えを求める
-            Dim sz答え As String = ""
-            sz答え = "0"
+            Dim sz答え As String = "0"
             Dim strA As String = ""
             Dim strB As String = ""
 
@@ -386,27 +385,27 @@ Public Class ObraNex
             Dim str答え As String = ""
             Dim i繰上 As Integer = 0
             Dim i桁数 As Integer = 0
-            Dim iA03 As Integer = 0
-            Dim iB03 As Integer = 0
+            Dim iA符号 As Integer = 0
+            Dim iB符号 As Integer = 0
 
             If str被加算.Length > 0 Then
                 If "+-".Contains(str被加算.Substring(0, 1)) Then
                     i桁数 = str被加算.Length - 1
-                    iA03 = 1
+                    iA符号 = 1
                 Else
                     i桁数 = str被加算.Length
                 End If
             End If
             If str加算.Length > 0 Then
                 If "+-".Contains(str加算.Substring(0, 1)) Then
-                    iB03 = 1
+                    iB符号 = 1
                 End If
             End If
 
             Dim iCnt01 As Integer = 0
             For iCnt01 = i桁数 - 1 To 0 Step -1
                 ' The offsets step over a leading sign character when reading digits.
-                str答え = cal_足算_Sub(str答え, str被加算.Substring(iCnt01 + iA03, 1), str加算.Substring(iCnt01 + iB03, 1), i繰上)
+                str答え = cal_足算_Sub(str答え, str被加算.Substring(iCnt01 + iA符号, 1), str加算.Substring(iCnt01 + iB符号, 1), i繰上)
             Next
             ' A carry out of the leftmost column becomes a new leading digit: "9" + "1" gives
             ' "10.".
@@ -478,20 +477,20 @@ Public Class ObraNex
             Dim str答え As String = ""
             Dim i繰上 As Integer = 0
             Dim i桁数 As Integer = 0
-            Dim iA03 As Integer = 0
-            Dim iB03 As Integer = 0
+            Dim iA符号 As Integer = 0
+            Dim iB符号 As Integer = 0
 
             If str被減算.Length > 0 Then
                 If "+-".Contains(str被減算.Substring(0, 1)) Then
                     i桁数 = str被減算.Length - 1
-                    iA03 = 1
+                    iA符号 = 1
                 Else
                     i桁数 = str被減算.Length
                 End If
             End If
             If str減算.Length > 0 Then
                 If "+-".Contains(str減算.Substring(0, 1)) Then
-                    iB03 = 1
+                    iB符号 = 1
                 End If
             End If
 
@@ -499,7 +498,7 @@ Public Class ObraNex
             For iCnt01 = i桁数 - 1 To 0 Step -1
                 ' Each step returns one digit, and a borrow of -1 is carried to the next digit on
                 ' the left.
-                str答え = cal_減算_Sub(str被減算.Substring(iCnt01 + iA03, 1), str減算.Substring(iCnt01 + iB03, 1), i繰上) & str答え
+                str答え = cal_減算_Sub(str被減算.Substring(iCnt01 + iA符号, 1), str減算.Substring(iCnt01 + iB符号, 1), i繰上) & str答え
             Next
 
             '単価変えた（桁数指定）桁数をつける
@@ -724,7 +723,7 @@ Public Class ObraNex
             ' reports "和暦" only when that probe matches, and only then is strMojiretu rewritten.
             strWin日付書式 = "西暦"
             ''Windows10　日付書式　和暦対応
-            If CDate("2019/5/1").ToString("ggyy").ToString = "令和2019" Then
+            If CDate("2019/5/1").ToString("ggyy") = "令和2019" Then
                 '令和対応の方
                 strWin日付書式 = "和暦"
                 ' Text whose year is 1000 or less is returned as given.
@@ -766,7 +765,7 @@ Public Class ObraNex
             Dim sks As New SybeNorData()
             ' A new CultureInfo gives a writable DateTimeFormatInfo, so its Calendar can be set to
             ' JapaneseCalendar without touching the current culture.
-            Dim dtFomat As System.Globalization.DateTimeFormatInfo = New System.Globalization.CultureInfo("ja-JP").DateTimeFormat
+            Dim dtFormat As System.Globalization.DateTimeFormatInfo = New System.Globalization.CultureInfo("ja-JP").DateTimeFormat
             ' Text that does not parse as a date comes back as is. "日付型" returns the text after
             ' the era rewrite.
             If IsDate(strMojiretu) = False Then
@@ -779,13 +778,13 @@ Public Class ObraNex
             End If
 
             If LCase(Left(strFormat, 1)) = "g" Then
-                dtFomat.Calendar = New System.Globalization.JapaneseCalendar()
-                Dim strTemp As String = CDate(strMojiretu).ToString(strFormat, dtFomat)
+                dtFormat.Calendar = New System.Globalization.JapaneseCalendar()
+                Dim strTemp As String = CDate(strMojiretu).ToString(strFormat, dtFormat)
                 Date_Time = sks.skReplace(strTemp, "01年", "元年")
                 Exit Function
             End If
             If strFormat.Contains("四月始和暦年度") Or strFormat.Contains("和暦年度") Then
-                dtFomat.Calendar = New System.Globalization.JapaneseCalendar()
+                dtFormat.Calendar = New System.Globalization.JapaneseCalendar()
                 If CDate(strMojiretu) = CDate("2019/04/02") _
                         OrElse CDate(strMojiretu) = CDate("平成31/04/02") Then
                     Date_Time = "令和1年度"
@@ -804,13 +803,13 @@ Public Class ObraNex
                         Date_Time = "令和元年度"
                         Exit Function
                     End If
-                    Date_Time = CDate(strMojiretu).ToString("ggyy'年'度", dtFomat)
+                    Date_Time = CDate(strMojiretu).ToString("ggyy'年'度", dtFormat)
                 Else
                     If strWin日付書式 = "西暦" Then
                         ' The first day of the same month a year earlier is formatted in the
                         ' Japanese calendar. So 2020/02/10 gives 平成31年度 before the skReplace call
                         ' with 平成31年 and 令和元年.
-                        Date_Time = sks.skReplace(DateSerial(Year(CDate(strMojiretu)) - 1, Month(CDate(strMojiretu)), 1).ToString("ggyy'年'度", dtFomat), "平成31年", "令和元年")
+                        Date_Time = sks.skReplace(DateSerial(Year(CDate(strMojiretu)) - 1, Month(CDate(strMojiretu)), 1).ToString("ggyy'年'度", dtFormat), "平成31年", "令和元年")
                         Exit Function
                     Else
                         If Year(CDate(strMojiretu)) = Year(CDate("2020/04/01")) _
@@ -820,17 +819,17 @@ Public Class ObraNex
                         End If
                         ' "gg" comes from the current culture's calendar; the year comes from the
                         ' Japanese calendar, less one.
-                        Date_Time = CDate(strMojiretu).ToString("gg") & CInt(CDate(strMojiretu).ToString("yyyy", dtFomat) - 1).ToString & "年度"
+                        Date_Time = CDate(strMojiretu).ToString("gg") & CInt(CDate(strMojiretu).ToString("yyyy", dtFormat) - 1).ToString & "年度"
                     End If
                 End If
             Else
                 If strFormat.Contains("西暦年度") Then
-                    dtFomat.Calendar = New System.Globalization.GregorianCalendar
+                    dtFormat.Calendar = New System.Globalization.GregorianCalendar
                     ' 2020/04/01 gives 2020年度, and 2020/02/10 gives 2019年度.
                     If Month(CDate(strMojiretu)) > 3 Then
-                        Date_Time = CDate(strMojiretu).ToString("yyyy年度", dtFomat)
+                        Date_Time = CDate(strMojiretu).ToString("yyyy年度", dtFormat)
                     Else
-                        Date_Time = CInt(CDate(strMojiretu).ToString("yyyy", dtFomat) - 1).ToString & "年度"
+                        Date_Time = CInt(CDate(strMojiretu).ToString("yyyy", dtFormat) - 1).ToString & "年度"
                     End If
                 Else
                     ' Any other format goes to Date.ToString under the current culture.
@@ -914,7 +913,6 @@ Public Class ObraNex
         ' HasY. With KurH 1, rounding goes through Kuraisage in Double. Otherwise it uses Decimal
         ' arithmetic or HasuSyori.
         Try
-            Dim ObraNex As New ObraNex()
             Dim JIS切り捨て As Decimal
             ' HasY \ 10 serves below as the mode, and JIS切り捨て as the offset added before Int or
             ' subtracted before cutting toward zero. \ first converts the Decimal to Long, which
@@ -941,7 +939,7 @@ Public Class ObraNex
             Dim wk数量 As Decimal
             Dim fKurJis As Boolean
             Dim Shori As String = ""
-            Dim strShori As Decimal
+            Dim decShori As Decimal
             seisuuKetaGensan = 0
             a = 0
             gensan = 0
@@ -980,7 +978,7 @@ Public Class ObraNex
                                 ' the quotient has no more integer digits than YuuH. For example,
                                 ' YuuH 3 and 123.45 have 3 digits, so it is True. The Decimal
                                 ' quotient is turned into text for CalcSeisuuKeta.
-                                If ObraNex.CalcSeisuuKeta(G014 / G013) <= YuuH Then
+                                If CalcSeisuuKeta(G014 / G013) <= YuuH Then
                                     fKurJis = True
                                 Else
                                     fKurJis = False
@@ -1004,18 +1002,18 @@ Public Class ObraNex
                                 ' with 0.5 gives -12.35, just as 12.3456 gives 12.35. HasM 2 swaps
                                 ' truncation (0) and round-up (0.9) for negatives.
                                 If ((HasM >= 1) And ((G014 / G013) < 0)) Then
-                                    strShori = JIS切り捨て
+                                    decShori = JIS切り捨て
                                     If HasM = 2 Then
                                         If JIS切り捨て = 0 Then
-                                            strShori = 0.9D
+                                            decShori = 0.9D
                                         Else
                                             If JIS切り捨て = 0.9 Then
-                                                strShori = 0
+                                                decShori = 0
                                             End If
                                         End If
                                     End If
-                                    If strShori = -1 Then
-                                        dWk数量 = ObraNex.HasuSyori("", "JIS" & Shori, 2, G014 / G013)
+                                    If decShori = -1 Then
+                                        dWk数量 = HasuSyori("", "JIS" & Shori, 2, G014 / G013)
                                     Else
                                         ' Mode 10 takes the quotient to a whole number toward
                                         ' zero.
@@ -1023,7 +1021,7 @@ Public Class ObraNex
                                             If (KurH = 1) Then
                                                 dWk数量 = CDec(Kuraisage(G014 / G013, 0, 0))
                                             Else
-                                                dWk数量 = ObraNex.HasuSyori("JIS切り捨て", 0, G014 / G013)
+                                                dWk数量 = HasuSyori("JIS切り捨て", 0, G014 / G013)
                                             End If
                                         Else
                                             If HasY \ 10 = 5 Then
@@ -1035,10 +1033,10 @@ Public Class ObraNex
                                                     seisuuKetaGensan = YuuH - 1 - Int(Val(Math.Log(Math.Abs(G014 / G013)) / Math.Log(10)))
                                                     If seisuuKetaGensan < 0 Then
                                                         If KurH = 1 Then
-                                                            dWk数量 = CDec(Kuraisage((G014 / G013), seisuuKetaGensan, strShori))
+                                                            dWk数量 = CDec(Kuraisage((G014 / G013), seisuuKetaGensan, decShori))
                                                         Else
                                                             gensan = Math.Pow(10, seisuuKetaGensan)
-                                                            dWk数量 = Fix(((G014 / G013) * gensan) - strShori) / gensan
+                                                            dWk数量 = Fix(((G014 / G013) * gensan) - decShori) / gensan
                                                         End If
                                                     Else
                                                         If (KurH = 1) Then
@@ -1051,51 +1049,51 @@ Public Class ObraNex
                                                     If (KurH = 1) Then
                                                         dWk数量 = CDec(Kuraisage((G014 / G013), 0, 0))
                                                     Else
-                                                        dWk数量 = ObraNex.HasuSyori("JIS切り捨て", 0, G014 / G013)
+                                                        dWk数量 = HasuSyori("JIS切り捨て", 0, G014 / G013)
                                                     End If
                                                 End If
                                             Else
                                                 If HasY \ 10 > 3 Then
                                                     seisuuKetaGensan = 3 - Int(Val(Math.Log(Math.Abs(G014 / G013)) / Math.Log(10)))
                                                     If (KurH = 1) Then
-                                                        dWk数量 = CDec(Kuraisage((G014 / G013), seisuuKetaGensan, strShori))
+                                                        dWk数量 = CDec(Kuraisage((G014 / G013), seisuuKetaGensan, decShori))
                                                     Else
                                                         gensan = Math.Pow(10, seisuuKetaGensan)
-                                                        dWk数量 = Fix(((G014 / G013) * gensan) - strShori) / gensan
+                                                        dWk数量 = Fix(((G014 / G013) * gensan) - decShori) / gensan
                                                     End If
                                                 Else
                                                     If HasY \ 10 > 2 Then
                                                         seisuuKetaGensan = 2 - Int(Val(Math.Log(Math.Abs(G014 / G013)) / Math.Log(10)))
                                                         If (KurH = 1) Then
-                                                            dWk数量 = CDec(Kuraisage((G014 / G013), seisuuKetaGensan, strShori))
+                                                            dWk数量 = CDec(Kuraisage((G014 / G013), seisuuKetaGensan, decShori))
                                                         Else
                                                             gensan = Math.Pow(10, seisuuKetaGensan)
-                                                            dWk数量 = Fix(((G014 / G013) * gensan) - strShori) / gensan
+                                                            dWk数量 = Fix(((G014 / G013) * gensan) - decShori) / gensan
                                                         End If
                                                     Else
                                                         If HasY \ 10 > 0 Then
                                                             ' Modes 1 and 2 start from four significant digits.
                                                             seisuuKetaGensan = 3 - Int(Val(Math.Log(Math.Abs(G014 / G013)) / Math.Log(10)))
                                                             If (KurH = 1) Then
-                                                                dWk数量 = (Kuraisage((G014 / G013), seisuuKetaGensan, strShori))
+                                                                dWk数量 = (Kuraisage((G014 / G013), seisuuKetaGensan, decShori))
                                                             Else
                                                                 gensan = Math.Pow(10, seisuuKetaGensan)
-                                                                dWk数量 = Fix(((G014 / G013) * gensan) - strShori) / gensan
+                                                                dWk数量 = Fix(((G014 / G013) * gensan) - decShori) / gensan
                                                             End If
                                                             If (HasY \ 10 > 1) And (seisuuKetaGensan > 2) Then
                                                                 If (KurH = 1) Then
                                                                     dWk数量 = (Kuraisage(dWk数量, 2, 5 / 10))
                                                                 Else
-                                                                    dWk数量 = CDec(ObraNex.HasuSyori("", "JIS四捨五入", 2, G014 / G013))
+                                                                    dWk数量 = CDec(HasuSyori("", "JIS四捨五入", 2, G014 / G013))
                                                                 End If
                                                             End If
                                                         Else
                                                             ' Mode 0 (HasY under 10) rounds the quotient to a
                                                             ' whole number using the offset.
                                                             If (KurH = 1) Then
-                                                                dWk数量 = CDec(Kuraisage((G014 / G013), 0, strShori))
+                                                                dWk数量 = CDec(Kuraisage((G014 / G013), 0, decShori))
                                                             Else
-                                                                dWk数量 = Fix((G014 / G013) - strShori)
+                                                                dWk数量 = Fix((G014 / G013) - decShori)
                                                             End If
                                                         End If
                                                     End If
@@ -1105,13 +1103,13 @@ Public Class ObraNex
                                     End If
                                 Else
                                     If JIS切り捨て = -1 Then
-                                        dWk数量 = CDec(ObraNex.HasuSyori("", Shori, 2, G014 / G013))
+                                        dWk数量 = CDec(HasuSyori("", Shori, 2, G014 / G013))
                                     Else
                                         If HasY \ 10 = 10 Then
                                             If (KurH = 1) Then
                                                 dWk数量 = CDec(Kuraisage((G014 / G013), 0, 0))
                                             Else
-                                                dWk数量 = ObraNex.HasuSyori("切り捨て", 0, G014 / G013)
+                                                dWk数量 = HasuSyori("切り捨て", 0, G014 / G013)
                                             End If
                                         Else
                                             If HasY \ 10 = 5 Then
@@ -1142,7 +1140,7 @@ Public Class ObraNex
                                                     If (KurH = 1) Then
                                                         dWk数量 = CDec(Kuraisage((G014 / G013), 0, 0))
                                                     Else
-                                                        dWk数量 = ObraNex.HasuSyori("切り捨て", 0, G014 / G013)
+                                                        dWk数量 = HasuSyori("切り捨て", 0, G014 / G013)
                                                     End If
                                                 End If
                                             Else
@@ -1166,7 +1164,7 @@ Public Class ObraNex
                                                         If (KurH = 1) Then
                                                             dWk数量 = CDec(Kuraisage((G014 / G013), seisuuKetaGensan, JIS切り捨て))
                                                         Else
-                                                            dWk数量 = CDec(ObraNex.HasuSyori("", Shori, 3, G014 / G013))
+                                                            dWk数量 = CDec(HasuSyori("", Shori, 3, G014 / G013))
                                                         End If
                                                     Else
                                                         If HasY \ 10 > 0 Then
@@ -1174,7 +1172,7 @@ Public Class ObraNex
                                                             If (KurH = 1) Then
                                                                 dWk数量 = (Kuraisage((G014 / G013), seisuuKetaGensan, JIS切り捨て))
                                                             Else
-                                                                dWk数量 = (ObraNex.HasuSyori("", Shori, 4, G014 / G013))
+                                                                dWk数量 = (HasuSyori("", Shori, 4, G014 / G013))
                                                             End If
                                                             ' In mode 2, a quotient under 10 (seisuuKetaGensan
                                                             ' above 2) is rounded once more. With KurH 1 the
@@ -1185,14 +1183,14 @@ Public Class ObraNex
                                                                 If (KurH = 1) Then
                                                                     dWk数量 = (Kuraisage(dWk数量, 2, 5 / 10))
                                                                 Else
-                                                                    dWk数量 = CDec(ObraNex.HasuSyori("", "四捨五入", 2, G014 / G013))
+                                                                    dWk数量 = CDec(HasuSyori("", "四捨五入", 2, G014 / G013))
                                                                 End If
                                                             End If
                                                         Else
                                                             If (KurH = 1) Then
                                                                 dWk数量 = CDec(Kuraisage((G014 / G013), 0, JIS切り捨て))
                                                             Else
-                                                                dWk数量 = CDec(ObraNex.HasuSyori(Shori, 0, G014 / G013))
+                                                                dWk数量 = CDec(HasuSyori(Shori, 0, G014 / G013))
                                                             End If
                                                         End If
                                                     End If
@@ -1377,7 +1375,6 @@ Public Class ObraNex
     '''    '''////////////////////////////////////////////////////////////////
     Function Hsusyori_Keisan(strMode As String, dec丸め桁 As Decimal, dec端数処理 As Decimal, HasM As Decimal, decAtai As Decimal) As Decimal
         Try
-            Dim ObraNex As New ObraNex()
             Dim strShori As String = ""
             ' With HasM 0, a negative value is floored after the offset is added. With 2 digits
             ' and 0.5, -1.234 becomes -123.4 + 0.5 = -122.9, Int gives -123, so the result is
@@ -1403,9 +1400,9 @@ Public Class ObraNex
                 ' other mode returns 0.
                 Select Case strMode
                     Case "有効桁"
-                        Return ObraNex.HasuSyori("", strShori, dec丸め桁, decAtai)
+                        Return HasuSyori("", strShori, dec丸め桁, decAtai)
                     Case "位止め"
-                        Return ObraNex.HasuSyori(strShori, dec丸め桁, decAtai)
+                        Return HasuSyori(strShori, dec丸め桁, decAtai)
                     Case Else
                         Return 0
                 End Select
@@ -1418,7 +1415,6 @@ Public Class ObraNex
 #Region "数量端数処理計算"
     Function SuuryouHsusyori_Keisan(intKyousei As Integer, strHasuuSyori As String, decTanka As Decimal, decKingaku As Decimal) As Decimal
         Try
-            Dim ObraNex As New ObraNex()
             Dim strSyori As String
             Dim intketa As Integer
             Dim dec数量 As Decimal
@@ -1446,11 +1442,11 @@ Public Class ObraNex
             ' For 0.004 with 小数第１位四捨五入, the rounds give 0, 0.0 and 0.00, and it settles at 0.004
             ' with 3 decimals.
             If blnKurisage = True Then
-                Do While ObraNex.HasuSyori(strSyori, intketa, dec数量) = 0 And intketa < 4
+                Do While HasuSyori(strSyori, intketa, dec数量) = 0 And intketa < 4
                     intketa = intketa + 1
                 Loop
             End If
-            Return ObraNex.HasuSyori(strSyori, intketa, dec数量)
+            Return HasuSyori(strSyori, intketa, dec数量)
         Catch ex As Exception
             Throw
         End Try
@@ -1470,7 +1466,6 @@ Public Class ObraNex
         Optional ByVal strKiso_IkkatuKubun As String = ""
         ) As Decimal
         Try
-            Dim ObraNex As New ObraNex()
             Dim strSyori As String
             Dim intketa As Integer
             strSyori = "四捨五入"
@@ -1499,7 +1494,7 @@ Public Class ObraNex
 
             ' Without a matching name, 四捨五入 at 2 decimals stays in force.
             Alias_Kansuu(strHasuuSyori, strSyori, intketa, decTanka)
-            Return ObraNex.HasuSyori(strSyori, intketa, decTanka)
+            Return HasuSyori(strSyori, intketa, decTanka)
         Catch ex As Exception
             Throw
         End Try
@@ -1684,28 +1679,28 @@ Public Class ObraNex
             '----------------------------------------------------------------------------------------------------
             '							各種処理方法による整数値への変換処理
             '----------------------------------------------------------------------------------------------------
-            Select Case LCase((StrConv(strSyori, VbStrConv.Wide)))
-                Case Is = LCase((StrConv("四捨五入", VbStrConv.Wide)))
+            Select Case LCase(StrConv(strSyori, VbStrConv.Wide))
+                Case Is = LCase(StrConv("四捨五入", VbStrConv.Wide))
                     objectSuti = Math.Round(Val(objectSuti), 0, MidpointRounding.AwayFromZero)
                 ' Here a value exactly half-way goes to the even neighbour. With intketa 2, 0.125
                 ' becomes 12.5, then 12, giving 0.12, while 0.375 becomes 37.5, then 38, giving
                 ' 0.38.
-                Case Is = LCase((StrConv("JIS四捨五入", VbStrConv.Wide)))
+                Case Is = LCase(StrConv("JIS四捨五入", VbStrConv.Wide))
                     'JISの方法！
                     '-------------------------------------------------
                     objectSuti = Math.Round(Val(objectSuti), 0, MidpointRounding.ToEven)
-                Case Is = LCase((StrConv("切り捨て", VbStrConv.Wide)))
+                Case Is = LCase(StrConv("切り捨て", VbStrConv.Wide))
                     ' Floor moves negatives down: -1.234 at 2 digits gives -1.24, while JIS切り捨て
                     ' gives -1.23 by cutting toward zero. In the same way, 切り上げ takes -1.231 to
                     ' -1.23, while JIS切り上げ moves away from zero to -1.24.
                     objectSuti = Math.Floor(Val(objectSuti))
-                Case Is = LCase((StrConv("切り上げ", VbStrConv.Wide)))
+                Case Is = LCase(StrConv("切り上げ", VbStrConv.Wide))
                     objectSuti = Math.Ceiling(Val(objectSuti))
-                Case Is = LCase((StrConv("JIS切り捨て", VbStrConv.Wide)))
+                Case Is = LCase(StrConv("JIS切り捨て", VbStrConv.Wide))
                     objectSuti = Math.Floor(Math.Abs(Val(objectSuti))) * Math.Sign(Val(objectSuti))
-                Case Is = LCase((StrConv("JIS切り上げ", VbStrConv.Wide)))
+                Case Is = LCase(StrConv("JIS切り上げ", VbStrConv.Wide))
                     objectSuti = Math.Ceiling(Math.Abs(Val(objectSuti))) * Math.Sign(Val(objectSuti))
-                Case Is = LCase((StrConv("abs", VbStrConv.Wide)))
+                Case Is = LCase(StrConv("abs", VbStrConv.Wide))
                     objectSuti = Math.Abs(Val(objectSuti))
                 ' This keyword is compared as written, without the widening and lowercasing
                 ' applied to the others. A keyword matching nothing returns message text in place
@@ -2274,10 +2269,10 @@ Public Class ObraNex
                     If Val(strHikisu(0)) <> 0 Then
                         ' With 小数位処理, a value below 10 ^ digits is only rounded to a whole number:
                         ' 12.34 with 3 gives 12.
-                        If Len(strHikisu(3)) > 0 And Val(strHikisu(0)) < Val("10") ^ Val(strHikisu(1)) Then
+                        If Len(strHikisu(3)) > 0 And Val(strHikisu(0)) < 10 ^ Val(strHikisu(1)) Then
                             strWork = Format(Int(Format((Val(strHikisu(0)) + Val(strHikisu(2))), "")), "")
                         Else
-                            strHikisu(3) = Format(Val("10") ^ (Val(strHikisu(1)) - 1 - Int(Val(Math.Log(Val(Math.Abs(Val(strHikisu(0))))) / Math.Log(10)))), "")
+                            strHikisu(3) = Format(10 ^ (Val(strHikisu(1)) - 1 - Int(Val(Math.Log(Val(Math.Abs(Val(strHikisu(0))))) / Math.Log(10)))), "")
                             strWork = _
                                 Format(Int(Format((Val(strHikisu(0)) * Val(strHikisu(3)) + Val(strHikisu(2))), "")) / Val(strHikisu(3)), "")
                         End If
@@ -2331,21 +2326,21 @@ Public Class ObraNex
 
         If hasu < 3 Then
             If (value < 0) Then
-                wkNum = -Int(-(value))
+                wkNum = -Int(-value)
             Else
                 wkNum = Int(value)
             End If
         ElseIf hasu < 8 Then
             If (value < 0) Then
-                wkNum = -(Int(-(value)) + 0.5)
+                wkNum = -(Int(-value) + 0.5)
             Else
                 wkNum = Int(value) + 0.5
             End If
         ElseIf hasu < 10 Then
             If (value < 0) Then
-                wkNum = -Int(-(value) + 1)
+                wkNum = -Int(-value + 1)
             Else
-                wkNum = Int(((value)) + 1)
+                wkNum = Int(value + 1)
             End If
         Else
             wkNum = value
