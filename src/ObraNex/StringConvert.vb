@@ -39,8 +39,7 @@ Public Class StringConvert
     ''' <param name="regmatch">正規表現Match文字列</param>
     ''' <returns>変換された半角文字列</returns>
     Public Function Hankaku(regmatch As System.Text.RegularExpressions.Match) As String
-        Dim regstr As String = regmatch.ToString
-        Return Me.Hankaku(regstr)
+        Return Me.Hankaku(regmatch.ToString)
     End Function
 
     ''' <summary>

@@ -12,11 +12,11 @@ Public Class SybeNorData
     Public Function ファイル名禁則文字処理(ByVal strFileName As String) As String
         Try
 
-            Dim jim As String
-            Dim jims() As String
-            jim = "< > ? [ ] : | * /"
-            jims = Split(jim, " ")
-            For Each s As String In jims
+            Dim str禁則文字 As String
+            Dim ary禁則文字() As String
+            str禁則文字 = "< > ? [ ] : | * /"
+            ary禁則文字 = Split(str禁則文字, " ")
+            For Each s As String In ary禁則文字
                 strFileName = skReplace(strFileName, s, StrConv(s, VbStrConv.Wide))
             Next
             Return strFileName
@@ -136,13 +136,11 @@ Public Class SybeNorData
 
             Dim mMatchCollection As System.Text.RegularExpressions.MatchCollection
             mMatchCollection = System.Text.RegularExpressions.Regex.Matches(InputText, mPattern)
-            mList = New List(Of String)
-            mList.Clear()
             For Each mObj As Object In mMatchCollection
                 mList.Add(mObj.ToString())
             Next
             If ModeDistinct Then
-                Return CType(mList, IEnumerable(Of String)).Distinct().ToArray()
+                Return mList.Distinct().ToArray()
             Else
                 Return mList.ToArray()
             End If
@@ -384,7 +382,6 @@ Public Class SybeNorData
 
 
             Dim str先 As String
-            str先 = ""
             If IsNothing(strA) Then
                 Return str元
             End If
@@ -498,7 +495,7 @@ Public Class SybeNorData
             ' Wrapping the text in delimiters lets the first and last pairs be found with the same
             ' search. Example: "a=1;b=2" becomes ";a=1;b=2;", splitting on ";b=" leaves "2;", and
             ' cutting at ";" gives "2".
-            strMoijiretu = strdelmita & strMoijiretu.TrimStart(New Char() {}) & strdelmita
+            strMoijiretu = strdelmita & strMoijiretu.TrimStart() & strdelmita
             Dim strKeyStart As String
             strKeyStart = strdelmita & strPrmKey.Trim & "="
             ' Only the first occurrence is used; later duplicates of the key are ignored.
@@ -584,7 +581,7 @@ Public Class SybeNorData
             Dim strAtai As String
             strAtai = ""
             If blnCompareMethodBinary Then
-                strMoijiretu = strdelmita & strMoijiretu.TrimStart(New Char() {}) & strdelmita
+                strMoijiretu = strdelmita & strMoijiretu.TrimStart() & strdelmita
                 Dim strKeyStart As String
                 strKeyStart = strdelmita & strPrmKey.Trim & "="
                 Dim strary() As String
@@ -684,12 +681,12 @@ Public Class SybeNorData
     Public Shared Function DictionaryToPrm(ByVal dic As Dictionary(Of String, String), ByVal parameterDelimiter As String, ByVal valueDelimiter As String) As String
 
         ' パラメータ文字列を生成する
-        Dim listt As New List(Of String)
+        Dim listItems As New List(Of String)
         For Each kvp As KeyValuePair(Of String, String) In dic
-            listt.Add(kvp.Key & valueDelimiter & kvp.Value)
+            listItems.Add(kvp.Key & valueDelimiter & kvp.Value)
         Next
 
-        Return String.Join(parameterDelimiter, listt)
+        Return String.Join(parameterDelimiter, listItems)
 
     End Function
 
@@ -701,9 +698,9 @@ Public Class SybeNorData
     Public Function PrmSet(ByVal strMoijiretu As String, ByVal strAtai As String) As String
         Dim dicFlag As New Dictionary(Of String, String)
 
-        Dim ja As String() = Split(strAtai, ";")
+        Dim ary As String() = Split(strAtai, ";")
 
-        For Each b As String In ja
+        For Each b As String In ary
             If Not String.IsNullOrWhiteSpace(b) Then
                 If Split(b, "=").Count < 2 Then
                     MessageBox.Show("PrmSet　[=]  がありません" & b)
@@ -818,10 +815,10 @@ Public Class SybeNorData
             '文字列Aに文字列bkeyと同じkey の　Valueが含まれていること
             Dim flg As Boolean = True
 
-            Dim keyt() As String = Split(strA, strDelimita)
+            Dim keyA() As String = Split(strA, strDelimita)
 
 
-            For Each a In keyt
+            For Each a In keyA
                 If Split(a, "=").Count = 2 Then
                     Dim k As String = Split(a, "=")(0)
                     If PrmGet(strB, k, strDelimita).Trim <> PrmGet(strA, k, strDelimita).Trim Then
@@ -1098,15 +1095,12 @@ Public Class SybeNorData
             Dim 処理文字 As String
             処理文字 = ""
 
-            Dim strrr As String()
-            strrr = Split(strRec_行, "[")
 
 
             ' The explicit marker is removed so it neither becomes a field nor ends up in a value.
             strRec_行 = Replace(strRec_行, "[-項目名-]", "")
 
             For Each str項目名 As String In str項目名Array
-                str項目名 = str項目名
 
                 Dim index項目名 As Integer = -1
                 Dim strKey As String = str項目名
@@ -1166,7 +1160,6 @@ Public Class SybeNorData
 
         Try
             Dim oDic As New Dictionary
-            Dim fncSK As New SybeNorData
 
             Dim str対象文字列 As String
             str対象文字列 = oDic.ValueGet(gdicprm, "対象文字列", "")
@@ -1180,47 +1173,47 @@ Public Class SybeNorData
 
             Dim strProperty() As String
 
-            strProperty = fncSK.ParameterCenter属性名配列(ary対象文字列(0))
+            strProperty = ParameterCenter属性名配列(ary対象文字列(0))
 
             If String.IsNullOrWhiteSpace(str取得項目) Then
                 str取得項目 = Join(strProperty, "[,]")
             End If
 
             ' Sized for every record; only rows within the date range are filled, and those are
-            ' copied into fary below.
+            ' copied into ary戻配列 below.
             Dim strary(ary対象文字列.Count - 1, Split(str取得項目, "[,]").Count - 1) As String
 
             Dim intRow As Integer = -1
             For lngCntr As Integer = 0 To ary対象文字列.Count - 1
                 ' Bracket widths are narrowed and delimiter tokens decoded before parsing, so
                 ' full-width "［径］" fields are found.
-                Dim str値 As String = fncSK.Delimita_Keyword_Nrrow(ary対象文字列(lngCntr))
-                str値 = fncSK.KeywordHenkanToKey(str値)
+                Dim str値 As String = Delimita_Keyword_Nrrow(ary対象文字列(lngCntr))
+                str値 = KeywordHenkanToKey(str値)
 
 
-                Dim ary値() As String = fncSK.ParameterCenter値取出(str値, strProperty)
+                Dim ary値() As String = ParameterCenter値取出(str値, strProperty)
 
-                If Not IsDate(str歩掛年月) OrElse fncSK.ParameterCenter値取出_有効範囲判定(str歩掛年月, ary値) Then
+                If Not IsDate(str歩掛年月) OrElse ParameterCenter値取出_有効範囲判定(str歩掛年月, ary値) Then
 
                     intRow = intRow + 1
                     For lngCntr2 As Integer = 0 To Split(str取得項目, "[,]").Count - 1
 
-                        Dim str値単 As String = fncSK.ParameterCenter値取出(str値, strProperty, Split(str取得項目, "[,]")(lngCntr2))
+                        Dim str値単 As String = ParameterCenter値取出(str値, strProperty, Split(str取得項目, "[,]")(lngCntr2))
                         strary(intRow, lngCntr2) = str値単
 
                     Next
                 End If
             Next
 
-            Dim fary(intRow, Split(str取得項目, "[,]").Count - 1) As String
+            Dim ary戻配列(intRow, Split(str取得項目, "[,]").Count - 1) As String
             For lngRow As Integer = 0 To intRow
                 For lngColumn As Integer = 0 To Split(str取得項目, "[,]").Count - 1
-                    fary(lngRow, lngColumn) = strary(lngRow, lngColumn)
+                    ary戻配列(lngRow, lngColumn) = strary(lngRow, lngColumn)
                 Next
             Next
 
             gdicprm.Clear()
-            gdicprm.Add("戻配列", fary)
+            gdicprm.Add("戻配列", ary戻配列)
             gdicprm.Add("取得項目", str取得項目)
             ' 行数 is the last row index, one less than the row count, and -1 when no record
             ' matched.
@@ -1284,14 +1277,14 @@ Public Class SybeNorData
             For Each 項目 As String In str
                 If 項目.StartsWith(キー名 & "[") Then
                     Dim 属性名1 As String = "[" & 属性名 & "]"
-                    Dim strting As Integer = 項目.IndexOf(属性名1)
-                    If strting > 0 Then
-                        Dim ending As Integer = 項目.IndexOf("[", strting + 1)
+                    Dim starting As Integer = 項目.IndexOf(属性名1)
+                    If starting > 0 Then
+                        Dim ending As Integer = 項目.IndexOf("[", starting + 1)
                         Dim str属性値 As String
                         If ending > 0 Then
-                            str属性値 = 項目.Substring(strting + 属性名1.Length, ending - strting - 属性名1.Length)
+                            str属性値 = 項目.Substring(starting + 属性名1.Length, ending - starting - 属性名1.Length)
                         Else
-                            str属性値 = 項目.Substring(strting + 属性名1.Length)
+                            str属性値 = 項目.Substring(starting + 属性名1.Length)
                         End If
                         If 属性名1 = "[表示する]" AndAlso str属性値.IndexOf(":") > 0 Then
                             Dim str条件式配列 As String()
@@ -1448,20 +1441,20 @@ Public Class SybeNorData
 
     End Function
     Private Function 取り消し_sub(ByVal str処理対象文字 As String, ByVal 開始文字 As String, ByVal 終了文字 As String)
-        Dim ri As Integer
-        Dim rk As Integer
+        Dim intStart As Integer
+        Dim intEnd As Integer
 
-        ri = str処理対象文字.IndexOf(開始文字)
-        If ri < 0 Then
+        intStart = str処理対象文字.IndexOf(開始文字)
+        If intStart < 0 Then
             Return str処理対象文字
         End If
         ' The end is searched only after the start, so an earlier end mark is ignored.
-        rk = str処理対象文字.IndexOf(終了文字, ri + 1)
+        intEnd = str処理対象文字.IndexOf(終了文字, intStart + 1)
 
-        If ri >= 0 And rk >= 0 Then
+        If intStart >= 0 And intEnd >= 0 Then
             ' The span runs from 開始文字 through the whole of 終了文字; with "(" and ")",
             ' "a(b)c" becomes "ac". An unmatched start leaves the text unchanged.
-            Return str処理対象文字.Remove(ri, rk + 終了文字.Length - ri)
+            Return str処理対象文字.Remove(intStart, intEnd + 終了文字.Length - intStart)
         Else
             Return str処理対象文字
         End If
@@ -1510,10 +1503,10 @@ Public Class SybeNorData
 
     Public Shared Function IsUpperLatin(c As Char) As Boolean
         ' A-Z（U+0041～U+005A）若しくはＡ-Ｚ（U+FF21～U+FF3A）
-        Return ((&H41 <= AscW(c) _
-                            AndAlso AscW(c) <= &H5A)) _
-        OrElse ((&HFF21 <= AscW(c) _
-                            AndAlso AscW(c) <= &HFF3A))
+        Return (&H41 <= AscW(c) _
+                            AndAlso AscW(c) <= &H5A) _
+        OrElse (&HFF21 <= AscW(c) _
+                            AndAlso AscW(c) <= &HFF3A)
     End Function
 
 
