@@ -41,31 +41,29 @@ Public Class Dictionary
         ' such value is re-parsed into a Dictionary(Of String, Object). JSON arrays start with "["
         ' and stay as they are.
         Try
-            Dim cls辞書 As New Dictionary
-
             Dim dicret = New System.Collections.Generic.Dictionary(Of String, Object)
 
             ' The top level is copied first, so values that are not converted keep their original
             ' objects in the result.
-            cls辞書.dicCopy(dicret, dic_元)
+            dicCopy(dicret, dic_元)
             For Each item As KeyValuePair(Of String, Object) In dic_元
-                Dim str値strimg As String = ""
+                Dim str値文字列 As String = ""
                 ' A value that is Nothing, or whose ToString throws, counts as empty text and is
                 ' never treated as JSON.
                 If IsNothing(item.Value) Then
-                    str値strimg = ""
+                    str値文字列 = ""
                 Else
                     Try
-                        str値strimg = item.Value.ToString
+                        str値文字列 = item.Value.ToString
                     Catch ex As Exception
-                        str値strimg = ""
+                        str値文字列 = ""
                     End Try
                 End If
                 '値の部分が{と前置してJson形式であれば、Dictionary(Of String, Object)形式に変換する
-                If str値strimg.TrimStart.StartsWith("{") Then
+                If str値文字列.TrimStart.StartsWith("{") Then
 
                     Dim dic値 As System.Collections.Generic.Dictionary(Of String, Object)
-                    dic値 = Newtonsoft.Json.JsonConvert.DeserializeObject(Of System.Collections.Generic.Dictionary(Of String, Object))(str値strimg)
+                    dic値 = Newtonsoft.Json.JsonConvert.DeserializeObject(Of System.Collections.Generic.Dictionary(Of String, Object))(str値文字列)
                     Dim dic値2 = JsonDeserialize_sub(dic値)
                     dicret(item.Key) = JsonDeserialize_sub(dic値2)
                 End If
@@ -89,17 +87,17 @@ Public Class Dictionary
         Try
             Dim strsp = ","
             Dim strKeys() As String
-            Dim strKeyWordBak = ""
+            Dim strKeySeparator = ""
 
             ' "[,]" in the key path switches the separator, so keys may contain commas. Otherwise
             ' "," separates the levels.
             If Not String.IsNullOrWhiteSpace(strKeyWord) AndAlso strKeyWord.Contains("[,]") Then
                 'カンマ自体がキーにする場合とるあえず
                 strKeys = Split(strKeyWord, "[,]")
-                strKeyWordBak = "[,]"
+                strKeySeparator = "[,]"
             Else
                 strKeys = Split(strKeyWord, strsp)
-                strKeyWordBak = strsp
+                strKeySeparator = strsp
             End If
             ' Every branch returns, so only the first key is handled here. Deeper keys are handled
             ' by the recursive call on the rest of the path.
@@ -122,14 +120,14 @@ Public Class Dictionary
 
                         Dim strKeyWord_ As String = ""
                         ' A path with no separator ends at this dictionary, like one ending in ",".
-                        If strKeyWord.IndexOf(strKeyWordBak) < 0 OrElse (strKeyWord.IndexOf(strKeyWordBak) + strKeyWordBak.Length) > strKeyWord.Length Then
+                        If strKeyWord.IndexOf(strKeySeparator) < 0 OrElse (strKeyWord.IndexOf(strKeySeparator) + strKeySeparator.Length) > strKeyWord.Length Then
                             '最後の「,」以降に文字列がありません。
                             strMes = "最後の「,」以降に文字列がありません。"
                             Return ""
                         Else
                             ' This is the rest of the path after the first separator. For example,
                             ' "A,B,C" continues as "B,C" in the child dictionary.
-                            strKeyWord_ = strKeyWord.Substring(strKeyWord.IndexOf(strKeyWordBak) + strKeyWordBak.Length)
+                            strKeyWord_ = strKeyWord.Substring(strKeyWord.IndexOf(strKeySeparator) + strKeySeparator.Length)
                         End If
 
                         '再帰呼し出し
@@ -599,24 +597,24 @@ Public Class Dictionary
     ''' <summary>
     ''' System.Collections.Specialized.OrderedDictionaryをDictionary(Of String, Object)へ変換
     ''' </summary>
-    ''' <param name="gdic">変換するOrderedDictionaryクラス</param>
+    ''' <param name="odic">変換するOrderedDictionaryクラス</param>
     ''' <returns>変換後Dictionary(Of String, Object)</returns>
     ''' <remarks></remarks>
-    Public Function Convert_To_GenericDictionary_From_OrderedDictionary(gdic As System.Collections.Specialized.OrderedDictionary) As System.Collections.Generic.Dictionary(Of String, Object)
-        Dim odic As New Dictionary(Of String, Object)
+    Public Function Convert_To_GenericDictionary_From_OrderedDictionary(odic As System.Collections.Specialized.OrderedDictionary) As System.Collections.Generic.Dictionary(Of String, Object)
+        Dim gdic As New Dictionary(Of String, Object)
         Try
-            Dim it As System.Collections.IDictionaryEnumerator = gdic.GetEnumerator()
+            Dim it As System.Collections.IDictionaryEnumerator = odic.GetEnumerator()
             While it.MoveNext()
                 Dim obj As Object = it.Current
                 ' The Object keys are converted to String. Keys whose text forms are equal make
                 ' Add throw.
-                odic.Add(obj.Key, obj.Value)
+                gdic.Add(obj.Key, obj.Value)
             End While
         Catch ex As Exception
             Throw
         End Try
 
-        Return odic
+        Return gdic
     End Function
 
 #End Region
@@ -719,7 +717,7 @@ Public Class Dictionary
     ''' <param name="DefaultValue">キー値がないときのデフォルト値（任意)</param>
     ''' <returns>キー存在時に値、キー存在しない場合、デフォルト値（省略時　型に応じた初期値)</returns>
     Public Function ValueGet(dic As System.Collections.Generic.Dictionary(Of String, Object), strKey As String, typValue As Type, DefaultValue As Object) As Object
-        Dim O_DEC As Object = DefaultValue
+        Dim objValue As Object = DefaultValue
         Dim strRet As String
         strRet = ""
         Try
@@ -761,48 +759,48 @@ Public Class Dictionary
                     Return datRet
                 Case GetType(Decimal).Name
                     If dic.ContainsKey(strKey) Then
-                        O_DEC = dic(strKey)
+                        objValue = dic(strKey)
                         ' A stored 0 or "" also counts as Nothing. The fallback is a boxed Integer
                         ' 0, not a value of the requested type.
-                        If O_DEC = Nothing Then
+                        If objValue = Nothing Then
                             Return 0
                         Else
                             ' Text values are converted with CType, and text that is not numeric
                             ' throws. The exception is rethrown at 764.
-                            Return CType(O_DEC, Decimal)
+                            Return CType(objValue, Decimal)
                         End If
                     Else
                         Return 0
                     End If
                 Case GetType(Single).Name
                     If dic.ContainsKey(strKey) Then
-                        O_DEC = dic(strKey)
-                        If O_DEC = Nothing Then
+                        objValue = dic(strKey)
+                        If objValue = Nothing Then
                             Return 0
                         Else
-                            Return CType(O_DEC, Single)
+                            Return CType(objValue, Single)
                         End If
                     Else
                         Return 0
                     End If
                 Case GetType(Double).Name
                     If dic.ContainsKey(strKey) Then
-                        O_DEC = dic(strKey)
-                        If O_DEC = Nothing Then
+                        objValue = dic(strKey)
+                        If objValue = Nothing Then
                             Return 0
                         Else
-                            Return CType(O_DEC, Double)
+                            Return CType(objValue, Double)
                         End If
                     Else
                         Return 0
                     End If
                 Case GetType(Boolean).Name
                     If dic.ContainsKey(strKey) Then
-                        O_DEC = dic(strKey)
-                        If O_DEC = Nothing Then
+                        objValue = dic(strKey)
+                        If objValue = Nothing Then
                             Return False
                         Else
-                            Return CType(O_DEC, Boolean)
+                            Return CType(objValue, Boolean)
                         End If
                     Else
                         Return False
@@ -811,9 +809,9 @@ Public Class Dictionary
                     ' When the key exists, its value is returned as stored, Nothing included. The
                     ' default is used only for a missing key.
                     If dic.ContainsKey(strKey) Then
-                        O_DEC = dic(strKey)
+                        objValue = dic(strKey)
                     End If
-                    Return O_DEC
+                    Return objValue
             End Select
 
         Catch ex As Exception
@@ -990,7 +988,6 @@ Public Class Dictionary
 
         Try
 
-            Dim skData As New ObraNex.SybeNorData   'スキル文字列の操作関数
             Dim skMath As New ObraNex.ObraNex
             ' Both sorted maps order by string. Every key ends in the record key, so two records
             ' with the same code still get distinct keys.
@@ -1044,14 +1041,14 @@ Public Class Dictionary
                         End If
                     Next
                     For Each kv2 As KeyValuePair(Of String, Integer) In dicKey
-                        Dim strprifix As String = ""
+                        Dim strPrefix As String = ""
                         If kv2.Key.LastIndexOf("_") > -1 Then
-                            strprifix = kv2.Key.Substring(0, kv2.Key.LastIndexOf("_"))
+                            strPrefix = kv2.Key.Substring(0, kv2.Key.LastIndexOf("_"))
                         Else
-                            strprifix = kv2.Key
+                            strPrefix = kv2.Key
                         End If
                         '同じコードがある場合、Key(コード)重複をさけるため後の文字列を追加
-                        dicKeyRows全等の場合.Add((strprifix & Space(intMaxLength)).Substring(0, intMaxLength) & "_" & skMath.StrSuti("D5", CObj(kv2.Value)), kv2.Value)
+                        dicKeyRows全等の場合.Add((strPrefix & Space(intMaxLength)).Substring(0, intMaxLength) & "_" & skMath.StrSuti("D5", CObj(kv2.Value)), kv2.Value)
                     Next
                     For Each kv As KeyValuePair(Of String, Integer) In dicKeyRows全等の場合
                         ' A record matched by an earlier segment keeps its earlier position.
@@ -1088,13 +1085,13 @@ Public Class Dictionary
                 dicKey.Add(strCode, kv.Key)
             Next
             For Each kv2 As KeyValuePair(Of String, Integer) In dicKey
-                Dim strprifix As String = ""
+                Dim strPrefix As String = ""
                 If kv2.Key.LastIndexOf("_") > -1 Then
-                    strprifix = kv2.Key.Substring(0, kv2.Key.LastIndexOf("_"))
+                    strPrefix = kv2.Key.Substring(0, kv2.Key.LastIndexOf("_"))
                 Else
-                    strprifix = kv2.Key
+                    strPrefix = kv2.Key
                 End If
-                dicKeyRows全等の場合.Add((strprifix & Space(intMaxLength)).Substring(0, intMaxLength) & "_" & skMath.StrSuti("D5", CObj(kv2.Value)), kv2.Value)
+                dicKeyRows全等の場合.Add((strPrefix & Space(intMaxLength)).Substring(0, intMaxLength) & "_" & skMath.StrSuti("D5", CObj(kv2.Value)), kv2.Value)
             Next
             For Each kv As KeyValuePair(Of String, Integer) In dicKeyRows全等の場合
                 If dicItiranW.ContainsKey(kv.Value) = False Then
@@ -1196,14 +1193,13 @@ Public Class Dictionary
     Public Function DicReverse(strKey As String, strPrm As String, ByRef dic As System.Collections.Generic.Dictionary(Of String, Object)) As Boolean
 
         Try
-            Dim cls辞書 As New Dictionary
             Dim dicTmp As New System.Collections.Generic.Dictionary(Of String, Object)
 
             If IsNothing(dic) Then
                 dic = New System.Collections.Generic.Dictionary(Of String, Object)
             End If
             'dic内の各アイテムはString（PLU等)かDictionaryの判定
-            cls辞書.dicserializeReverce(0, dicTmp, strPrm)
+            dicserializeReverce(0, dicTmp, strPrm)
 
             ' Only nested entries whose key equals the trimmed strKey are merged, and their
             ' children overwrite existing keys in dic. Top-level string entries are ignored.
@@ -1421,11 +1417,9 @@ Public Class Dictionary
     ''' still reads it.
     ''' </summary>
     Public Function JsonSerialize(dic As Dictionary(Of String, Object)) As String
-        Dim rtn As String = ""
         Try
             'Json文字列　シリアライズ
-            rtn = Newtonsoft.Json.JsonConvert.SerializeObject(dic, Newtonsoft.Json.Formatting.Indented)
-            Return rtn
+            Return Newtonsoft.Json.JsonConvert.SerializeObject(dic, Newtonsoft.Json.Formatting.Indented)
 
         Catch ex As Exception
             Throw New Exception("JsonSerialize シリアライズに失敗しました。", ex)
