@@ -269,14 +269,14 @@ Public Class SkFile
         '制御コードでUnicodeとSJIS(0x00～0x06, 0x7F, 0xFF)のどれでもないものがあれば、
         'バイナリとみなす
         For i = 0 To Length - 1
-            b1 = CType(bytes(i), Byte)
+            b1 = bytes(i)
             ' A 0x00 followed by a byte of 0x7F or less returns UTF-16 little-endian at once. Any
             ' other byte in this set marks the data as binary, and Nothing is returned after the
             ' loop.
             If (b1 <= &H6 OrElse b1 = &H7F OrElse b1 = &HFF) Then
                 IsBinary = True
                 'UnicodeであることがほぼKnownならbreak;
-                If (b1 = &H0 AndAlso i < Length - 1 AndAlso CType(bytes(i + 1), Byte) <= &H7F) Then
+                If (b1 = &H0 AndAlso i < Length - 1 AndAlso bytes(i + 1) <= &H7F) Then
                     Return System.Text.Encoding.Unicode
                 End If
             End If
@@ -287,15 +287,15 @@ Public Class SkFile
         End If
 
         'ESCも0x80以上のバイトもなければASCIIとみなす
-        Dim CanBeEUC As Boolean = True
+        Dim IsAscii As Boolean = True
         For i = 0 To Length - 1
-            b1 = CType(bytes(i), Byte)
+            b1 = bytes(i)
             If (b1 = &H1B OrElse (&H80 <= b1)) Then
-                CanBeEUC = False
+                IsAscii = False
                 Exit For
             End If
         Next
-        If (CanBeEUC) Then
+        If (IsAscii) Then
             Return System.Text.Encoding.ASCII
         End If
         'JISであることがほぼKnownならbreak
@@ -329,8 +329,8 @@ Public Class SkFile
                     If (i < Length - 5 AndAlso
                             b2 = &H26 AndAlso b3 = &H40 AndAlso
                             b4 = &H1B AndAlso
-                            CType(bytes(i + 4), Byte) = &H24 AndAlso
-                            CType(bytes(i + 5), Byte) = &H42) Then
+                            bytes(i + 4) = &H24 AndAlso
+                            bytes(i + 5) = &H42) Then
                         'JIS X 0213:2004
                         Return System.Text.Encoding.GetEncoding(50220)
                     End If
@@ -346,8 +346,8 @@ Public Class SkFile
         ' Each match skips its trail bytes by advancing the loop counter, so overlapping pairs are
         ' not counted twice.
         For i = 0 To Length - 2
-            b1 = CType(bytes(i), Byte)
-            b2 = CType(bytes(i + 1), Byte)
+            b1 = bytes(i)
+            b2 = bytes(i + 1)
             If ((&H81 <= b1 AndAlso b1 <= &H9F) OrElse (&HE0 <= b1 AndAlso b1 <= &HFC)) Then
                 If ((&H40 <= b2 AndAlso b2 <= &H7E) OrElse (&H80 <= b2 AndAlso b2 <= &HFC)) Then
                     sjisHit += 2
@@ -358,13 +358,13 @@ Public Class SkFile
 
         ' sjisSurrHit counts EUC-JP patterns and selects code page 51932.
         For i = 0 To Length - 2
-            b1 = CType(bytes(i), Byte)
-            b2 = CType(bytes(i + 1), Byte)
+            b1 = bytes(i)
+            b2 = bytes(i + 1)
             If ((&HA1 <= b1 AndAlso b1 <= &HFE AndAlso &HA1 <= b2 AndAlso b2 <= &HFE) OrElse (b1 = &H8E AndAlso &HA1 <= b2 AndAlso b2 <= &HDF)) Then
                 sjisSurrHit += 2
                 i += 1
             ElseIf (i < Length - 2) Then
-                b3 = CType(bytes(i + 2), Byte)
+                b3 = bytes(i + 2)
                 If (b1 = &H8F AndAlso &HA1 <= b2 AndAlso b2 <= &HFE AndAlso &HA1 <= b3 AndAlso b3 <= &HFE) Then
                     sjisSurrHit += 3
                     i += 2
@@ -373,13 +373,13 @@ Public Class SkFile
         Next
 
         For i = 0 To Length - 2
-            b1 = CType(bytes(i), Byte)
-            b2 = CType(bytes(i + 1), Byte)
+            b1 = bytes(i)
+            b2 = bytes(i + 1)
             If (&HC0 <= b1 AndAlso b1 <= &HDF AndAlso &H80 <= b2 AndAlso b2 <= &HBF) Then
                 utf8Hit += 2
                 i += 1
             ElseIf (i < Length - 2) Then
-                b3 = CType(bytes(i + 2), Byte)
+                b3 = bytes(i + 2)
                 If (&HE0 <= b1 AndAlso b1 <= &HEF AndAlso &H80 <= b2 AndAlso b2 <= &HBF AndAlso &H80 <= b3 AndAlso b3 <= &HBF) Then
                     utf8Hit += 3
                     i += 2
@@ -471,7 +471,7 @@ Public Class SkFile
         Dim intTryCounter As Integer = 0 'コピー処理カウンタ
         Dim intResult As Integer = 0 'コピー処理結果（0:失敗 -1:成功）
 
-        Dim YLogWriter As New SkLog.SKEventLog
+        Dim objLogWriter As New SkLog.SKEventLog
 
         While intTryCounter < 3
 
@@ -494,7 +494,7 @@ Public Class SkFile
                 intTryCounter = intTryCounter + 1
                 ' Inside Catch, Err holds the caught exception's number and message. The entry is
                 ' written as Information.
-                YLogWriter.WriteEntry("skfile:" & Err.Number.ToString & ":" & Err.Description, EventLogEntryType.Information)
+                objLogWriter.WriteEntry("skfile:" & Err.Number.ToString & ":" & Err.Description, EventLogEntryType.Information)
                 GoTo LOOP_WAIT
             End Try
 
@@ -511,7 +511,7 @@ LOOP_WAIT:
 
         '処理結果が失敗だった場合、ログに出力
         If intResult = 0 Then
-            YLogWriter.WriteEntry("skfile:ファイルコピーのリトライ回数が3回を超えたため、処理を中断しました。", EventLogEntryType.Information)
+            objLogWriter.WriteEntry("skfile:ファイルコピーのリトライ回数が3回を超えたため、処理を中断しました。", EventLogEntryType.Information)
         End If
 
     End Sub
@@ -524,8 +524,8 @@ LOOP_WAIT:
         Try
             worker()
         Catch ex As Exception
-            Dim YLogWriter As New SkLog.SKEventLog
-            YLogWriter.WriteEntry("skfile:" & Err.Number.ToString & ":" & Err.Description, EventLogEntryType.Information)
+            Dim objLogWriter As New SkLog.SKEventLog
+            objLogWriter.WriteEntry("skfile:" & Err.Number.ToString & ":" & Err.Description, EventLogEntryType.Information)
         End Try
     End Sub
 
@@ -550,10 +550,8 @@ LOOP_WAIT:
 
         ' The file is sent to the Recycle Bin rather than removed permanently.
         Dim strFromPath As String
-        Dim strToPath As String
 
         strFromPath = mstrFromPath
-        strToPath = mstrToPath
 
         '//ファイル削除
         FileIO.FileSystem.DeleteFile(strFromPath, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
@@ -581,7 +579,7 @@ LOOP_WAIT:
         ' result, so only the text before the first Chr(0) is returned. When ApName or KeyName is
         ' Nothing, the API returns a null-separated list and only its first entry is kept.
         Dim strRet As String
-        Dim kk As Integer
+        Dim intNullPos As Integer
 
         '255分の戻り値を初期化
         strRet = Space(255)
@@ -590,9 +588,9 @@ LOOP_WAIT:
         GetPrivateProfileString(ApName, KeyName, Defaults, strRet, Len(strRet), Filename)
 
         '余分なキャラクタを削除
-        kk = InStr(strRet, Chr(0))
+        intNullPos = InStr(strRet, Chr(0))
 
-        IniFile_Get = Left(strRet, kk - 1)
+        IniFile_Get = Left(strRet, intNullPos - 1)
 
     End Function
 
@@ -609,8 +607,8 @@ LOOP_WAIT:
         If SubFolderName Is Nothing OrElse SubFolderName.Length = 0 Then
             GetApplicationDataPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "CalvaNor", ProgramName & ProgramSubName)
         Else
-            Dim junctionPoint As String = System.IO.Path.Combine(SubFolderName)
-            GetApplicationDataPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "CalvaNor", ProgramName & ProgramSubName, junctionPoint)
+            Dim strSubFolder As String = System.IO.Path.Combine(SubFolderName)
+            GetApplicationDataPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "CalvaNor", ProgramName & ProgramSubName, strSubFolder)
         End If
     End Function
 

@@ -38,7 +38,7 @@ Public Class SKFileLog
     Private Function WriteToFile(strMessage As String, Optional intType As EventLogEntryType = EventLogEntryType.Error, Optional intLogID As Int32? = Nothing) As Boolean
 
         Try
-            If intLogID Is Nothing = True Then
+            If intLogID Is Nothing Then
                 '' 通常ログ
                 System.IO.File.AppendAllText( _
                     Me.strLogFile, _
