@@ -1,7 +1,8 @@
 Imports System.Runtime.InteropServices
 
 ''' <summary>
-''' Declared again below as Partial Module LockStarApi, and both declarations form one module.
+''' Declared again in LockStarApi.SKAPI.vb as Partial Module LockStarApi, and both declarations form
+''' one module.
 ''' Declare without Ansi or Unicode marshals String parameters as ANSI.
 ''' </summary>
 Module LockStarApi
