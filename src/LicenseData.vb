@@ -4,11 +4,11 @@
 ''' </summary>
 Public Class LicenseData
 
-    Private _LicenseTyep As LicenseType = LicenseType.None
+    Private _LicenseType As LicenseType = LicenseType.None
 
     Public ReadOnly Property LicenseType As LicenseType
         Get
-            Return _LicenseTyep
+            Return _LicenseType
         End Get
     End Property
 
@@ -201,7 +201,7 @@ Public Class LicenseData
     ''' There is no setter, so the type chosen here stays for the object's lifetime.
     ''' </summary>
     Public Sub New(type As LicenseType)
-        _LicenseTyep = type
+        _LicenseType = type
     End Sub
 
 End Class

@@ -50,25 +50,25 @@ Public Class SkSecurity
     Public Sub Angoka(ByRef strOrg As String, ByRef strCryptoData As String, ByRef bytCryptoData() As Byte, _
                                 bytkey() As Byte, bytIV() As Byte)
         ' 暗号化：文字列をバイト型配列へ変換します。(エンコード:.NET Framework 既定の Encoding)
-        Dim ret As Byte
+        Dim bytData As Byte
         Dim bytArray() As Byte = System.Text.Encoding.Default.GetBytes(strOrg)
         Dim ms As New MemoryStream
         ' RijndaelManagedオブジェクト生成
-        Dim tdes As New RijndaelManaged
+        Dim rijndael As New RijndaelManaged
         Try
             ' ストリームへ書き込む
             Dim cs As New System.Security.Cryptography.CryptoStream(ms, _
-                                tdes.CreateEncryptor(bytkey, bytIV), CryptoStreamMode.Write)
+                                rijndael.CreateEncryptor(bytkey, bytIV), CryptoStreamMode.Write)
             cs.Write(bytArray, 0, bytArray.Length)
             cs.FlushFinalBlock()
 
             'MemoryStreamの内容をバイト型配列にする
             bytCryptoData = ms.ToArray
-            For Each ret In bytCryptoData
+            For Each bytData In bytCryptoData
                 If strCryptoData = "" Then
-                    strCryptoData = ret.ToString
+                    strCryptoData = bytData.ToString
                 Else
-                    strCryptoData = strCryptoData + "_" + ret.ToString
+                    strCryptoData = strCryptoData + "_" + bytData.ToString
                 End If
             Next
 
@@ -95,10 +95,10 @@ Public Class SkSecurity
         Dim msResult As New MemoryStream(bytCryptoData)
 
         ' RijndaelManaged オブジェクト
-        Dim tdes As New RijndaelManaged
+        Dim rijndael As New RijndaelManaged
         Try
             ' CryptoStream オブジェクトを作成します。(Using: 復号エラーでも変換と共に閉じる)
-            Using ictResult As ICryptoTransform = tdes.CreateDecryptor(bytkey, bytIV), csResult As New CryptoStream(msResult,
+            Using ictResult As ICryptoTransform = rijndael.CreateDecryptor(bytkey, bytIV), csResult As New CryptoStream(msResult,
                                 ictResult, CryptoStreamMode.Read)
 
                 ' StreamReader オブジェクトを作成します。(Angoka と同じ既定の Encoding で読む)
@@ -146,10 +146,10 @@ Public Class SkSecurity
         Next
 
         Dim msResult As New MemoryStream(bytCryptoData)
-        Dim tdes As New RijndaelManaged
+        Dim rijndael As New RijndaelManaged
         Try
             ' CryptoStream オブジェクトを作成します。(Using: 復号エラーでも変換と共に閉じる)
-            Using ictResult As ICryptoTransform = tdes.CreateDecryptor(bytkey, bytIV), csResult As New CryptoStream(msResult, _
+            Using ictResult As ICryptoTransform = rijndael.CreateDecryptor(bytkey, bytIV), csResult As New CryptoStream(msResult, _
                                 ictResult, CryptoStreamMode.Read)
 
                 'StreamReader オブジェクトを作成します。(Angoka と同じ既定の Encoding で読む)
@@ -337,7 +337,7 @@ Public Class SecurityAngo
             '長さが同じになるまで、XORをとる
             Dim j As Integer = 0
             For i As Integer = 0 To bytes.Length - 1
-                newBytes(j) = CType(newBytes(j) Xor bytes(i), Byte)
+                newBytes(j) = newBytes(j) Xor bytes(i)
                 j += 1
                 If j >= newBytes.Length Then
                     j = 0
